@@ -1,0 +1,9 @@
+using System;
+
+namespace E045LAC.BusinessEntity
+{
+    public class Dispositivo
+    {
+        public String Modelo { get; set; }
+    }
+}
