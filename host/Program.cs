@@ -63,6 +63,8 @@ namespace Host
             var culture = new CultureInfo("pt-BR");
             CultureInfo.DefaultThreadCurrentCulture = CultureInfo.DefaultThreadCurrentUICulture = culture;
             Thread.CurrentThread.CurrentCulture = Thread.CurrentThread.CurrentUICulture = culture;
+            // Fonts for PDFsharp, which reads them through Windows' GDI where the parts ran.
+            PdfFonts.FontResolver.Register();
 
             Type type = FindType(name) ?? throw new ArgumentException("no class with ProgId or name " + name);
             bool isStatic = type.IsAbstract && type.IsSealed;

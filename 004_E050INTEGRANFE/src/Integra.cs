@@ -399,7 +399,7 @@ namespace E050INTEGRANFE
 
                 xDocument.LoadXml(msgXML);
 
-                if (xDocument["NFe"]["infNFe"]["dest"]["indIEDest"].InnerText == "2" || xDocument["NFe"]["infNFe"]["dest"]["indIEDest"].InnerText == "9")
+                if (xDocument["NFe"]["infNFe"]["dest"]["indIEDest"] != null && (xDocument["NFe"]["infNFe"]["dest"]["indIEDest"].InnerText == "2" || xDocument["NFe"]["infNFe"]["dest"]["indIEDest"].InnerText == "9"))
                     ieDest = "ISENTO";
 
                 indIEDest = xDocument["NFe"]["infNFe"]["dest"]["indIEDest"] == null ? "" : xDocument["NFe"]["infNFe"]["dest"]["indIEDest"].InnerText;
