@@ -46,8 +46,7 @@ namespace Host
             }
             var result = Call(args[0], members, args[i], args.Skip(i + 1).ToArray());
             foreach (var pair in result)
-                Console.WriteLine(pair.Key + " = " + JsonConvert.SerializeObject(Printable(pair.Value), Formatting.None,
-                    new JsonSerializerSettings { ReferenceLoopHandling = ReferenceLoopHandling.Ignore }));
+                Console.WriteLine(pair.Key + " = " + JsonConvert.SerializeObject(Printable(pair.Value)));
             return 0;
         }
 
@@ -187,17 +186,24 @@ namespace Host
             return session;
         }
 
-        /// <summary>A session or dictionary prints as its keys and values.</summary>
+        /// <summary>A session or dictionary prints as its keys and values; what JSON can't hold, as its text.</summary>
         static object Printable(object value)
         {
             if (value == null) return null;
+            if (value is object[] array) return array.Select(Printable).ToArray();
             var type = value.GetType();
             if (type.FullName == "ASPTypeLibrary.Session")
                 return Printable(type.GetProperty("Contents").GetValue(value));
-            var item = type.GetProperty("Item");
-            if (value is IEnumerable keys && !(value is string) && !(value is IDictionary) && item != null && item.GetIndexParameters().Length == 1)
-                return keys.Cast<object>().ToDictionary(k => k.ToString(), k => Printable(item.GetValue(value, new[] { k })));
-            return value;
+            if (type.Namespace == "ASPTypeLibrary" || type.Namespace == "Scripting")
+                return ((IEnumerable)value).Cast<object>().ToDictionary(k => k.ToString(), k => Printable(type.GetProperty("Item").GetValue(value, new[] { k })));
+            try
+            {
+                return JToken.FromObject(value, JsonSerializer.Create(new JsonSerializerSettings { ReferenceLoopHandling = ReferenceLoopHandling.Ignore }));
+            }
+            catch (Exception)
+            {
+                return value.ToString();
+            }
         }
     }
 }

@@ -112,9 +112,9 @@ namespace E047CCE
 
             arrDadosDevConvert = cartaCorrecaoUI.ConvertToJSON(jsonString, ref outMsgRet);
 
-            // The result is dynamic, so Cast fails at runtime unless the converted value is
-            // enumerable.
-            return arrDadosDevConvert.Cast<object>().ToArray();
+            // The result is dynamic, so it is cast to IEnumerable for Cast to bind; a value that
+            // is not enumerable fails at runtime.
+            return ((IEnumerable)arrDadosDevConvert).Cast<object>().ToArray();
         }
 
         public string AlteraNovoValor(string inStrConectaDBNet, string inStrBancoDados, int inIntUsuarioInternetId, int inIntCTe_Id, string campoAlterado, int EndPessoaId, int ContainerId, int LacreId, ref string outMsgRet)

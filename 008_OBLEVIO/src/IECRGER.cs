@@ -6,7 +6,7 @@ using OBLEVIO.Helpers;
 using OBLEVIO.Data.Repository;
 using System.Runtime.InteropServices;
 
-namespace OBLEVIO
+namespace OBLEVIO.Interfaces
 {
     [ComVisible(true)]
     [InterfaceType(ComInterfaceType.InterfaceIsDual)]

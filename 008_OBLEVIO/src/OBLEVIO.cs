@@ -716,7 +716,7 @@ namespace OBLEVIO
                 StringBuilder query = new StringBuilder();
                 query.AppendLine("Select Parametro");
                 query.AppendLine("From   Tab_Parametro_Sistema");
-                query.AppendLine("Where  Tab_Parametro_Sistema_Id = ?Parametro?");
+                query.AppendLine("Where  Tab_Parametro_Sistema_Id = ?id?");
 
                 valorParametro = new GenericDAO(conectadb).ExecuteScalar<string>(query.ToString(), parametroId.ToInt());
             }
@@ -732,6 +732,94 @@ namespace OBLEVIO
                 return 10;
             }
             return 0;
+        }
+        public int gBusca_Geral_Mais_Colunas(string conectadb, string empresaId, string inUsuarioId, string bancoDados, string nomeProduto, string nomeTabela, string nomeCampo, string nomeCampoId, string filtroSql, string campoOrder, string conteudoCampo, out object arrNomeCampo, out object arrNomeCampoId, out string qtdeOcorr, out string msgRet, object arrNomecoluna, object arrFormatocoluna, string qtdeColunas, out string arrConteudoColuna)
+        {
+            var ret = BuscaMaisColunas(conectadb, inUsuarioId, bancoDados, nomeTabela, nomeCampo, nomeCampoId, filtroSql, campoOrder, conteudoCampo, out arrNomeCampo, out arrNomeCampoId, out qtdeOcorr, out msgRet, arrNomecoluna, arrFormatocoluna, qtdeColunas, out var conteudo, null, false);
+            arrConteudoColuna = conteudo == null ? null : string.Join("|", conteudo.Cast<object>());
+            return ret;
+        }
+
+        public int gBusca_Geral_Mais_Colunas_Novo(string conectadb, string empresaId, string inUsuarioId, string bancoDados, string nomeProduto, string nomeTabela, string nomeCampo, string nomeCampoId, string filtroSql, string campoOrder, string conteudoCampo, out object arrNomeCampo, out object arrNomeCampoId, out string qtdeOcorr, out string msgRet, object arrNomecoluna, object arrFormatocoluna, string qtdeColunas, out object arrConteudoColuna, string tipoSelec)
+        {
+            var ret = BuscaMaisColunas(conectadb, inUsuarioId, bancoDados, nomeTabela, nomeCampo, nomeCampoId, filtroSql, campoOrder, conteudoCampo, out arrNomeCampo, out arrNomeCampoId, out qtdeOcorr, out msgRet, arrNomecoluna, arrFormatocoluna, qtdeColunas, out var conteudo, tipoSelec, true);
+            arrConteudoColuna = conteudo;
+            return ret;
+        }
+
+        private int BuscaMaisColunas(string conectadb, string inUsuarioId, string bancoDados, string nomeTabela, string nomeCampo, string nomeCampoId, string filtroSql, string campoOrder, string conteudoCampo, out object arrNomeCampo, out object arrNomeCampoId, out string qtdeOcorr, out string msgRet, object arrNomecoluna, object arrFormatocoluna, string qtdeColunas, out object[,] arrConteudoColuna, string tipoSelec, bool novo)
+        {
+            msgRet = null;
+            arrNomeCampo = null;
+            arrNomeCampoId = null;
+            arrConteudoColuna = null;
+            qtdeOcorr = null;
+
+            int usuarioId = inUsuarioId?.ToInt() ?? 0;
+
+            try
+            {
+                nomeTabela = nomeTabela?.ToUpper();
+                nomeCampo = nomeCampo?.ToUpper();
+                filtroSql = filtroSql?.ToUpper();
+                conteudoCampo = conteudoCampo?.Trim().ToUpper().RetiraCaspeta();
+
+                if (usuarioId == 0)
+                    throw new ExceptionSig("Não foi possível identificar seu usuário. Faça o logon novamente");
+
+                if (string.IsNullOrWhiteSpace(nomeTabela) || string.IsNullOrWhiteSpace(nomeCampo) || string.IsNullOrWhiteSpace(nomeCampoId))
+                    throw new ExceptionSig("Parâmetros da pesquisa incompletos. Faça o logon novamente");
+
+                var colunas = ((Array)arrNomecoluna).Cast<object>().Take(qtdeColunas.ToInt()).Select(c => c?.ToString()).ToArray();
+                var formatos = ((Array)arrFormatocoluna).Cast<object>().Select(f => f?.ToString()).ToArray();
+                var igual = tipoSelec == "=";
+
+                StringBuilder clausulaSql = new StringBuilder();
+                if (novo && !string.IsNullOrWhiteSpace(conteudoCampo))
+                {
+                    clausulaSql.AppendLine("Select    Count(*) Contador");
+                    clausulaSql.AppendLine("From     " + nomeTabela);
+                    clausulaSql.AppendLine("Where    " + nomeCampo + " = ?conteudoCampo?");
+                    if (!string.IsNullOrWhiteSpace(filtroSql))
+                        clausulaSql.AppendLine("And " + filtroSql);
+
+                    var contador = new GenericDAO(conectadb).ExecuteScalar<int>(clausulaSql.ToString(), new { conteudoCampo });
+                    if (contador == 0)
+                        throw new ExceptionSig("Pesquisa não encontrou nenhuma ocorrência que atenda ao critério informado");
+                    igual |= contador == 1;
+                    clausulaSql.Clear();
+                }
+
+                clausulaSql.AppendLine("Select   " + StringHelpers.ConcatCampoSQL(bancoDados, new[] { nomeCampo, nomeCampoId }.Concat(colunas).ToArray()));
+                clausulaSql.AppendLine("From     " + nomeTabela);
+                if (!string.IsNullOrWhiteSpace(conteudoCampo))
+                    clausulaSql.AppendLine("Where     " + nomeCampo + (igual ? " = " : " Like ") + "?conteudoCampo?");
+
+                if (!string.IsNullOrWhiteSpace(filtroSql))
+                    clausulaSql.AppendLine((string.IsNullOrWhiteSpace(conteudoCampo) ? "Where" : "And") + " " + filtroSql);
+
+                clausulaSql.AppendLine("Order By " + (string.IsNullOrWhiteSpace(campoOrder) ? nomeCampo : campoOrder));
+
+                var returnQuery = new GenericDAO(conectadb).Query(clausulaSql.ToString(), new { conteudoCampo = igual ? conteudoCampo : conteudoCampo + "%" }).Cast<IDictionary<string, object>>().ToList();
+                if (returnQuery.Count == 0)
+                    throw new ExceptionSig("Pesquisa não encontrou nenhuma ocorrência.");
+
+                arrNomeCampo = returnQuery.Select(l => l.Values.ToArray()[0]).ToArray();
+                arrNomeCampoId = returnQuery.Select(l => l.Values.ToArray()[1]).ToArray();
+                arrConteudoColuna = returnQuery.Select(l => l.Values.Skip(2).Select((v, j) => v is IFormattable f && !string.IsNullOrEmpty(formatos.ElementAtOrDefault(j)) ? f.ToString(formatos[j], null) : v).ToArray()).ToArray().ImperativeConvert();
+                qtdeOcorr = returnQuery.Count.ToString();
+                return 0;
+            }
+            catch (ExceptionSig ex)
+            {
+                msgRet = ex.Message;
+                return 10;
+            }
+            catch (Exception ex)
+            {
+                msgRet = new DatabaseLog().GravaLog("Não foi possível realizar a busca dos dados", ex, conectadb, usuarioId);
+                return 10;
+            }
         }
     }
 }

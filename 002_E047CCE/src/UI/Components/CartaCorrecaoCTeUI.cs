@@ -1,6 +1,5 @@
 using E047CCE.BusinessEntity;
 using E047CCE.BusinessObject;
-using E047CCE.Mapeamento;
 using System.Xml;
 
 namespace E047CCE.UI.Components

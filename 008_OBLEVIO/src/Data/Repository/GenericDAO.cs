@@ -28,6 +28,21 @@ namespace OBLEVIO.Data.Repository
             }
         }
 
+        public T ExecuteScalar<T>(string sqlCommand, object param)
+        {
+            using (var conection = Connection)
+            {
+                return conection.ExecuteScalar<T>(sqlCommand, param);
+            }
+        }
+        public IEnumerable<dynamic> Query(string sqlCommand, object param)
+        {
+            using (var conection = Connection)
+            {
+                return conection.Query(sqlCommand, param);
+            }
+        }
+
         public IEnumerable<T> Query<T>(string sqlCommand)
         {
             using (var conection = Connection)
