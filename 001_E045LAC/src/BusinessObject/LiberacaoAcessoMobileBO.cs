@@ -84,11 +84,11 @@ namespace E045LAC.BusinessObject
             // be null, or ToUpper throws.
             if (bancoDados.ToUpper() == "ORACLE")
             {
-                _databaseSettings.Database = DatabaseEnum.Oracle;
+                _databaseSettings.Database = DatabaseEnum.ORACLE;
             }
             else
             {
-                _databaseSettings.Database = DatabaseEnum.SqlServer;
+                _databaseSettings.Database = DatabaseEnum.SQLSERVER;
             }
 
             ParametroHelper.DatabaseSettings = _databaseSettings;
