@@ -1398,10 +1398,10 @@ namespace ECRFTPNET
 				using (FluentFTP.FtpClient conn = new FluentFTP.FtpClient(servidorDeFTP, usuarioFTP, senhaFTP))
 				{
 					conn.EncryptionMode = FluentFTP.FtpEncryptionMode.Explicit;
+					conn.Port = portaFTP;
 
 					// Explicit mode opens a plain connection and upgrades it to TLS before login;
-					// the port comes from the FtpClient default because the portaFTP copy is never
-					// passed in.
+					// a PortaFTP of 0 leaves the FtpClient default (21).
 					conn.Connect();
 
 					// Listando os arquivos dentro da Pasta

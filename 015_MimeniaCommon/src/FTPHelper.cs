@@ -294,7 +294,7 @@ namespace Mimenia.Common
                 }
 
                 //verificando se o arquivo local permanece dentro da pasta informada
-                string pastaBase = Path.GetFullPath(this._pastaLocal).TrimEnd('\\') + "\\";
+                string pastaBase = Path.GetFullPath(this._pastaLocal).TrimEnd(Path.DirectorySeparatorChar) + Path.DirectorySeparatorChar;
                 // GetFullPath resolves ".." segments, so "..\x.txt" lands outside the folder and
                 // is rejected below.
                 string caminhoArquivoLocal = Path.GetFullPath(this._pastaLocal + "\\" + this._arquivoDownload);

@@ -1,7 +1,6 @@
 // Stand-in for Microsoft.Practices.EnterpriseLibrary.Data (not served): the members the parts call,
 // handing on to MySqlConnector against MariaDB, which stands in for SQL Server and Oracle.
 using System;
-using System.Collections;
 using System.Configuration;
 using System.Data;
 using System.Data.Common;
@@ -66,9 +65,19 @@ namespace Microsoft.Practices.EnterpriseLibrary.Data
         /// <summary>The connection string named by &lt;dataConfiguration defaultDatabase="..."/&gt; in the caller's config.</summary>
         public static Database CreateDatabase()
         {
-            var name = (string)((IDictionary)ConfigurationManager.GetSection("dataConfiguration"))["defaultDatabase"];
+            var name = ((Configuration.DatabaseSettings)ConfigurationManager.GetSection("dataConfiguration")).DefaultDatabase;
             return new Sql.SqlDatabase(ConfigurationManager.ConnectionStrings[name].ConnectionString);
         }
+    }
+}
+
+namespace Microsoft.Practices.EnterpriseLibrary.Data.Configuration
+{
+    /// <summary>The config section &lt;dataConfiguration defaultDatabase="..."/&gt;.</summary>
+    public class DatabaseSettings : ConfigurationSection
+    {
+        [ConfigurationProperty("defaultDatabase")]
+        public string DefaultDatabase => (string)this["defaultDatabase"];
     }
 }
 
