@@ -1,5 +1,6 @@
 # FTP server of the tests (pyftpdlib): user backoffice, password backoffice, folder given;
-# with a certificate file, explicit FTPS (AUTH TLS). Usage: ftpd.py PORT FOLDER [CERTFILE KEYFILE]
+# with a certificate file, explicit FTPS (AUTH TLS), TLS required on the control and the data
+# connections. Usage: ftpd.py PORT FOLDER [CERTFILE KEYFILE]
 import fnmatch
 import os
 import sys
@@ -29,6 +30,7 @@ class Handler(TLS_FTPHandler if len(sys.argv) > 3 else FTPHandler):
 
 if len(sys.argv) > 3:
     Handler.certfile, Handler.keyfile = sys.argv[3], sys.argv[4]
+    Handler.tls_control_required = Handler.tls_data_required = True
 Handler.authorizer = DummyAuthorizer()
 Handler.authorizer.add_user("backoffice", "backoffice", sys.argv[2], perm="elradfmwMT")
 FTPServer(("127.0.0.1", int(sys.argv[1])), Handler).serve_forever()

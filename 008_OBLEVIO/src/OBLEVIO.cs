@@ -30,7 +30,7 @@ namespace OBLEVIO
                 nomeTabela = nomeTabela?.ToUpper();
                 nomeCampo = nomeCampo?.ToUpper();
                 if (filtroSql?.Length > 255)
-                    filtroSql = filtroSql.Substring(1, 255) + filtroSql.Substring(256, filtroSql.Length - 255);
+                    filtroSql = filtroSql.Substring(0, 255) + filtroSql.Substring(255, filtroSql.Length - 255);
                 filtroSql = filtroSql?.ToUpper();
                 conteudoCampo = conteudoCampo?.Trim().ToUpper().RetiraCaspeta();
                 if (usuarioId == 0)
@@ -118,7 +118,7 @@ namespace OBLEVIO
                 nomeTabela = nomeTabela?.ToUpper();
                 nomeCampo = nomeCampo?.ToUpper();
                 if (filtroSql?.Length > 255)
-                    filtroSql = filtroSql.Substring(1, 255) + filtroSql.Substring(256, filtroSql.Length - 255);
+                    filtroSql = filtroSql.Substring(0, 255) + filtroSql.Substring(255, filtroSql.Length - 255);
                 filtroSql = filtroSql?.ToUpper();
                 conteudoCampo = conteudoCampo?.Trim().ToUpper().RetiraCaspeta();
 
@@ -322,7 +322,7 @@ namespace OBLEVIO
                 filtroSql = filtroSql?.ToUpper();
 
                 if (filtroSql?.Length > 255)
-                    filtroSql = filtroSql.Substring(1, 255) + filtroSql.Substring(256, filtroSql.Length - 255);
+                    filtroSql = filtroSql.Substring(0, 255) + filtroSql.Substring(255, filtroSql.Length - 255);
 
                 conteudoCampo = conteudoCampo?.Trim().ToUpper().RetiraCaspeta();
 
@@ -421,7 +421,7 @@ namespace OBLEVIO
                 conteudoCampo = conteudoCampo?.ToUpper();
 
                 if (filtroSql?.Length > 255)
-                    filtroSql = filtroSql.Substring(1, 255) + filtroSql.Substring(256, filtroSql.Length - 255);
+                    filtroSql = filtroSql.Substring(0, 255) + filtroSql.Substring(255, filtroSql.Length - 255);
 
                 filtroSql = filtroSql?.ToUpper();
 
@@ -716,9 +716,9 @@ namespace OBLEVIO
                 StringBuilder query = new StringBuilder();
                 query.AppendLine("Select Parametro");
                 query.AppendLine("From   Tab_Parametro_Sistema");
-                query.AppendLine("Where  Tab_Parametro_Sistema_Id = ?id?");
+                query.AppendLine("Where  Tab_Parametro_Sistema_Id = ?Parametro?");
 
-                valorParametro = new GenericDAO(conectadb).ExecuteScalar<string>(query.ToString(), parametroId.ToInt());
+                valorParametro = new GenericDAO(conectadb).ExecuteScalar<string>(query.ToString(), new { Parametro = parametroId.ToInt() });
             }
             catch (ExceptionSig ex)
             {

@@ -24,16 +24,15 @@ Public Class CancelamentoService
             Exit Function
         End If
 
-        ' Justification is required only for motive 36. Integer Equals matches only a boxed
-        ' Integer 36, so a String or Long 36 skips both checks.
-        If Trim(inVntJustificativa) = "" And Int(36).Equals(inVntMotivo_ID) Then
+        ' Justification is required only for motive 36.
+        If Trim(inVntJustificativa) = "" And Val(inVntMotivo_ID) = 36 Then
             outVntCodigoRetorno = 10
             outVntDescricao = "Informe a justificativa do cancelamento."
             Exit Function
         End If
 
         ' Length counts after trimming, so "  abc  " counts as 3.
-        If Trim(inVntJustificativa).Length < 15 And Int(36).Equals(inVntMotivo_ID) Then
+        If Trim(inVntJustificativa).Length < 15 And Val(inVntMotivo_ID) = 36 Then
             outVntCodigoRetorno = 10
             outVntDescricao = "A justificativa do cancelamento deve ter, no mínimo, 15 caracteres."
             Exit Function

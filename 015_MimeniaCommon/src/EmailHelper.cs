@@ -185,6 +185,7 @@ namespace Mimenia.Common
                     // The log text is passed with 255, and ValorizarMensagem is called before the
                     // other fields here.
                     _objLogMsgHelper.ValorizarMensagem("Falha no envio de e-mail (" + token + ") com a descrição: " + e.Error.ToString(), 255);
+                    _objLogMsgHelper.GravarLogMsg();
                 }
                 catch (Exception)
                 {

@@ -432,6 +432,9 @@ namespace Mimenia.Common
                 reqFTP.UseBinary = true;
                 reqFTP.UsePassive = this._modoPassivo;
 
+                if (this._enableSSL)
+                    reqFTP.EnableSsl = true;
+
                 if (this._usuarioFTP != "" && this._usuarioFTP != null)
                     reqFTP.Credentials = new NetworkCredential(this._usuarioFTP, this._senhaFTP);
 
@@ -510,6 +513,9 @@ namespace Mimenia.Common
                 reqFTP = (FtpWebRequest)FtpWebRequest.Create(new System.Uri("ftp://" + this._enderecoFTP + "/" + this._arquivoDownload));
                 reqFTP.UseBinary = true;
                 reqFTP.UsePassive = this._modoPassivo;
+
+                if (this._enableSSL)
+                    reqFTP.EnableSsl = true;
 
                 if (this._usuarioFTP != "" && this._usuarioFTP != null)
                     reqFTP.Credentials = new NetworkCredential(this._usuarioFTP, this._senhaFTP);

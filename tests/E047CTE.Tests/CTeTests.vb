@@ -26,11 +26,17 @@ Public Class CTeTests
     <Theory>
     <InlineData(True, "Erro de digitação no valor do frete", 1, "Informe a chave de acesso.")>
     <InlineData(False, "curta", 36, "A justificativa do cancelamento deve ter, no mínimo, 15 caracteres.")>
-    Public Sub CancelamentoRecusadoNaoEnviaNada(semChave As Boolean, justificativa As String, motivo As Integer, mensagem As String)
+    <InlineData(False, "curta", "36", "A justificativa do cancelamento deve ter, no mínimo, 15 caracteres.")>
+    <InlineData(False, "", CShort(36), "Informe a justificativa do cancelamento.")>
+    Public Sub CancelamentoRecusadoNaoEnviaNada(semChave As Boolean, justificativa As String, motivo As Object, mensagem As String)
         Dim chave = If(semChave, " ", NovaChave())
         Dim cte As New Global.E047CTE.E047CTE.CTe With {.UrlCte = Url}
         Dim codigo As Object = Nothing, descricao As Object = Nothing
         Assert.Equal(10, cte.gCancela_CTe(chave, justificativa, codigo, descricao, Nothing, Nothing, motivo))
+        Assert.Equal(10, codigo)
+        Assert.Equal(mensagem, descricao)
+        codigo = Nothing : descricao = Nothing
+        Call New Global.E047CTE.CancelamentoService(Url).Cancela(chave, justificativa, codigo, descricao, Nothing, Nothing, motivo)
         Assert.Equal(10, codigo)
         Assert.Equal(mensagem, descricao)
         If Not semChave Then

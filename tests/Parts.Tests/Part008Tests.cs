@@ -48,6 +48,19 @@ namespace Parts.Tests
         }
 
         [Theory]
+        [InlineData("gBusca_Geral", "ACME TRANSPORTES", new[] { Oracle, "1", "7", "ORACLE", "BO", "VCLIENTE", "NOME", "PESSOA_ID", "PESSOA_ID IN (1", "", "acme" })]
+        [InlineData("gBusca_Geral2", "CANCELA CTE", new[] { Mssql, "1", "7", "SQLSERVER", "BO", "PARTICUL_FUNCAO", "DESCRICAO", "PARTICUL_FUNCAO_ID", "PARTICUL_FUNCAO_ID IN (20", "", "c", "" })]
+        [InlineData("gBusca_Geral_Novo", "ACME LOGISTICA", new[] { Oracle, "1", "7", "ORACLE", "BO", "VCLIENTE", "NOME", "PESSOA_ID", "PESSOA_ID IN (2", "", "acme logistica", "" })]
+        [InlineData("gBusca_Geral_Titulo", "ACME TRANSPORTES", new[] { Oracle, "1", "7", "ORACLE", "BO", "VCLIENTE", "NOME", "PESSOA_ID", "PESSOA_ID IN (1", "", "acme transportes", "Nome" })]
+        public void Filter_longer_than_255_characters_is_kept_whole(string method, string nome, string[] args)
+        {
+            args[8] += string.Concat(Enumerable.Range(9801, 50).Select(i => "," + i)) + ")";
+            var r = Ger(method, args);
+            Assert.Equal(0, r["Return"]);
+            Assert.Contains(nome, Flat(r["arrNomeCampo"]).Concat(Flat(r["arrNomeCampoId"])));
+        }
+
+        [Theory]
         [InlineData("Pesquisa não encontrou nenhuma ocorrência que atenda ao critério informado", "gBusca_Geral_Novo", new[] { Oracle, "1", "7", "ORACLE", "BO", "VCLIENTE", "NOME", "PESSOA_ID", "", "", "acme", "" })]
         [InlineData("Pesquisa não encontrou nenhuma ocorrência que atenda ao conteúdo informado para o campo Funcao.", "gBusca_Geral_Titulo", new[] { Mssql, "1", "7", "SQLSERVER", "BO", "PARTICUL_FUNCAO", "DESCRICAO", "PARTICUL_FUNCAO_ID", "", "", "xx", "Funcao" })]
         [InlineData("Pesquisa não encontrou nenhuma ocorrência", "gBusca_Geral_Id", new[] { Odbc, "1", "7", "MYSQL", "BO", "PESSOA", "NOME", "PESSOA_ID", "99", "" })]

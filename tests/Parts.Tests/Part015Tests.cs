@@ -101,6 +101,7 @@ namespace Parts.Tests
                 .Select(File.ReadAllText).Single(m => m.Contains(assunto));
             Assert.Contains("attachment; filename=anexo015.txt", recebido);
             Assert.Equal(StatusEnvio.Falha, EnviarEmail(assunto, "2524", anexo));
+            Assert.Equal(1L, MariaDb.Scalar("SELECT COUNT(*) FROM LOG_MSG WHERE MSG01 LIKE @p0", "Falha no envio de e-mail (" + assunto + ") com a descrição: %"));
         }
 
         public class Item

@@ -47,11 +47,11 @@ Public Class CTe
             outVntCodigoRetorno = 10
             outVntDescricao = "Informe a chave de acesso."
             Return vntRetorno
-        ElseIf Trim(inVntJustificativa) = "" And Int(36).Equals(inVntMotivo_ID) Then
+        ElseIf Trim(inVntJustificativa) = "" And Val(inVntMotivo_ID) = 36 Then
             outVntCodigoRetorno = 10
             outVntDescricao = "Informe a justificativa do cancelamento."
             Return vntRetorno
-        ElseIf Trim(inVntJustificativa).Length() < 15 And Int(36).Equals(inVntMotivo_ID) Then
+        ElseIf Trim(inVntJustificativa).Length() < 15 And Val(inVntMotivo_ID) = 36 Then
             outVntCodigoRetorno = 10
             outVntDescricao = "A justificativa do cancelamento deve ter, no mínimo, 15 caracteres."
             Return vntRetorno
