@@ -88,7 +88,8 @@ END //
 CREATE OR REPLACE PROCEDURE SP_047_CCE_CONTEUDO_XML02(In_Ide_RemetenteCTe INT, In_xPath VARCHAR(400), In_NrIndice INT,
   OUT Out_Conteudo VARCHAR(2050))
 BEGIN
-  SELECT ExtractValue(XML_AUTORIZACAO, REGEXP_REPLACE(In_xPath, '/([^/]+)$', CONCAT('[', GREATEST(IFNULL(In_NrIndice, 1), 1), ']/\\1')))
+  SELECT REPLACE(REPLACE(REPLACE(ExtractValue(XML_AUTORIZACAO, REGEXP_REPLACE(In_xPath, '/([^/]+)$', CONCAT('[', GREATEST(IFNULL(In_NrIndice, 1), 1), ']/\\1'))),
+           '&lt;', '<'), '&gt;', '>'), '&amp;', '&')
     INTO Out_Conteudo FROM CCE_DOCTO_CTE WHERE CTE_ID = In_Ide_RemetenteCTe;
 END //
 
@@ -105,9 +106,10 @@ CREATE OR REPLACE PROCEDURE SP_050_ALT_NOVO_VALOR_DOCTO(Ide_RemetenteCTe INT, te
 BEGIN
   DECLARE campo VARCHAR(60) DEFAULT JSON_VALUE(termoAlter, '$.campoAlterado');
   UPDATE CCE_DOCTO_CTE
-     SET XML_AUTORIZACAO = UpdateXML(XML_AUTORIZACAO,
+     SET XML_AUTORIZACAO = IFNULL(UpdateXML(XML_AUTORIZACAO,
            CONCAT('//', JSON_VALUE(termoAlter, '$.grupoAlterado'), '[', IFNULL(JSON_VALUE(termoAlter, '$.nroItemAlterado'), 1), ']/', campo),
-           CONCAT('<', campo, '>', JSON_VALUE(termoAlter, '$.valorAlterado'), '</', campo, '>'))
+           CONCAT('<', campo, '>', REPLACE(REPLACE(REPLACE(JSON_VALUE(termoAlter, '$.valorAlterado'), '&', '&amp;'), '<', '&lt;'), '>', '&gt;'),
+             '</', campo, '>')), XML_AUTORIZACAO)
    WHERE CTE_ID = Ide_RemetenteCTe;
   SELECT XML_AUTORIZACAO FROM CCE_DOCTO_CTE WHERE CTE_ID = Ide_RemetenteCTe;
 END //

@@ -1,6 +1,6 @@
 // Stand-in for the CT-e web service (WebServiceCte.Service of 011/012): Cancelar, Inutilizar, RegistrarCartaCorrecao and
-// ConsultarEventos. Keeps in memory what it is sent: a cancellation (by access key) and a voided range get a protocol
-// number and date, correction letters are stored per DoctoTransporteId and ConsultarEventos (type 2) returns them.
+// ConsultarEventos. A cancellation (kept in memory by access key) and a voided range get a protocol number and date,
+// correction letters are kept per DoctoTransporteId and ConsultarEventos (type 2) returns them.
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -11,7 +11,6 @@ namespace SoapServices
     static class CteService
     {
         static readonly Dictionary<string, string> Cancelados = new Dictionary<string, string>();
-        static readonly Dictionary<string, XElement> Inutilizados = new Dictionary<string, XElement>();
         static readonly Dictionary<int, List<XElement>> Cartas = new Dictionary<int, List<XElement>>();
         static readonly string[] CamposCCe = { "DoctoTransporteId", "RegistroEventoId", "GrupoAlterado", "CampoAlterado", "Indice",
             "ValorOriginal", "ValorAlterado", "DataRegistro", "Usuario", "Motivo", "MotivoOutros", "IDReferencia" };
@@ -46,10 +45,8 @@ namespace SoapServices
         static object Inutilizar(XElement req)
         {
             var faixa = req.Descendants().First(d => d.Name.LocalName == "inutilizacao");
-            var numero = (++protocolo).ToString();
-            Inutilizados[numero] = faixa;
             return Retorno(req, 0, "Inutilização de números homologada (" + Campo(faixa, "numeroDe") + " a " + Campo(faixa, "numeroAte") + ")",
-                numero, DateTime.Now.ToString("s"));
+                (++protocolo).ToString(), DateTime.Now.ToString("s"));
         }
 
         static object RegistrarCartaCorrecao(XElement req)

@@ -75,6 +75,17 @@ namespace Parts.Tests
         }
 
         [Fact]
+        public void AlteraNovoValor_escapes_the_value_and_keeps_the_xml_when_no_field_is_named()
+        {
+            HostCall.Run(Cce, "AlteraNovoValor", Cs, Provider, "1", "2", "{\"grupoAlterado\":\"compl\",\"campoAlterado\":\"xObs\",\"valorAlterado\":\"Silva & Filhos <Ltda>\"}", "0", "0", "0");
+            HostCall.Run(Cce, "AlteraNovoValor", Cs, Provider, "1", "2", "{\"grupoAlterado\":\"compl\",\"valorAlterado\":\"x\"}", "0", "0", "0");
+
+            var texto = JObject.FromObject(HostCall.Run(Cce, "ConsultaTextoXmlAutorizacao", Cs, Provider, "1", "2", "1", "0")["Return"]);
+            Assert.Equal("Silva & Filhos <Ltda>", (string)texto["Conteudo"]);
+            Assert.Contains("<xObs>Silva &amp; Filhos &lt;Ltda&gt;</xObs>", (string)HostCall.Run(Cce, "ConsultaXmlAutorizacao", Cs, Provider, "1", "2")["Return"]);
+        }
+
+        [Fact]
         public void ConvertToJSON_gives_the_array_values()
         {
             var r = HostCall.Run(Cce, "ConvertToJSON", "[\"a\",1]");

@@ -31,5 +31,17 @@ namespace Parts.Tests
             Assert.Equal(5, r["Return"]);
             Assert.Equal("Serviço de consulta de nota fiscal da FR instável. Documento 1234 não encontrado", r["msgRet"]);
         }
+
+        [Fact]
+        public void ConsultaWSNFeConecta_with_projeto_imo_stops_at_the_given_exec_of_the_ncm()
+        {
+            var r = HostCall.Run("E050INTEGRANFE44.Integra", "ConsultaWSNFeConecta", "99888777000199", "TOKEN", Chave, "N", "S",
+                "Driver={MariaDB Unicode};Server=127.0.0.1;Port=3306;Database=backoffice;User=backoffice;Password=backoffice");
+            Assert.Equal(10, r["Return"]);
+            Assert.StartsWith("Problema na gravação de NCM.", (string)r["msgRet"]);
+            Assert.Contains("near 'exec Sp_061_Insere_Novo_Ncm ?,?'", (string)r["msgRet"]);
+            Assert.Equal("10050.00", r["vNF"]);
+            Assert.Equal("72085100", r["outAllNcm"]);
+        }
     }
 }

@@ -58,7 +58,6 @@ namespace Parts.Tests
 
         [Theory]
         [InlineData("{\"a\":1,\"b\":\"x\",\"c\":[1,2]}", "{\"a\":1,\"b\":\"x\",\"c\":[1,2]}")]
-        [InlineData("[1,\"x\"]", "[1,\"x\"]")]
         [InlineData("texto", "\"texto\"")]
         public void ConvertToJSON_serializes_dictionary_as_object_else_as_is(string entrada, string expected)
         {
@@ -68,15 +67,16 @@ namespace Parts.Tests
         [Fact]
         public void JsonToObject_gives_script_array_with_dictionaries()
         {
-            var result = (object[])HostCall.Run(ProgId, "JsonToObject", "[1,\"x\",{\"a\":[true],\"b\":null},[3]]")["Return"];
-            Assert.Equal(4, result.Length);
-            Assert.Equal(1L, result[0]);
+            var result = (object[])HostCall.Run(ProgId, "JsonToObject", "[1,\"x\",{\"a\":[true],\"b\":null},[3000000000],\"2024-01-13T10:00:00\"]")["Return"];
+            Assert.Equal(5, result.Length);
+            Assert.Equal(1, result[0]);
             Assert.Equal("x", result[1]);
             Assert.Equal("Scripting.Dictionary", result[2].GetType().FullName);
             Assert.Equal(new[] { "a", "b" }, Keys(result[2]));
             Assert.Equal(new object[] { true }, Item(result[2], "a"));
             Assert.Null(Item(result[2], "b"));
-            Assert.Equal(new object[] { 3L }, result[3]);
+            Assert.Equal(new object[] { 3000000000d }, result[3]);
+            Assert.Equal("2024-01-13T10:00:00", result[4]);
         }
 
         [Theory]
