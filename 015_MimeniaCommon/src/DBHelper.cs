@@ -213,14 +213,14 @@ namespace Mimenia.Common
     public static class DBHelper<T>
     {
         /// <summary>
-        /// Default for DBNull by T: "" for string, a zero of type T for the listed numerics,
-        /// DateTime.MinValue for DateTime, otherwise null.
+        /// Default for DBNull by T: "" for string, a zero of type T for char and the listed
+        /// numerics, DateTime.MinValue for DateTime, otherwise null (default(T) in Null).
         /// </summary>
         private static Object defaultValue(Object obj)
         {
             Object _return = null;
 
-            if (typeof(T).Equals(typeof(char)) || typeof(T).Equals(typeof(String)))
+            if (typeof(T).Equals(typeof(String)))
             {
                 _return = String.Empty;
             }
@@ -257,7 +257,7 @@ namespace Mimenia.Common
             if (obj != DBNull.Value)
                 return (T)obj;
             else
-                return (T)defaultValue(obj);
+                return (T)(defaultValue(obj) ?? default(T));
         }
     }
 }

@@ -2,6 +2,7 @@ using System;
 using System.Net.Mail;
 using System.Net;
 using System.ComponentModel;
+using System.Runtime.CompilerServices;
 using System.Threading;
 
 namespace Mimenia.Common
@@ -14,8 +15,8 @@ namespace Mimenia.Common
     public class EmailHelper
     {
         /// <summary>
-        /// The send state is static, so all callers share one message and one SmtpClient, and only
-        /// one send is in flight at a time.
+        /// The send state is static, so all callers share one message and one SmtpClient; callers
+        /// enter EnviarEmail one at a time, and only one send is in flight at a time.
         /// </summary>
         static StatusEnvio mailSent;
         static MailMessage mail;
@@ -39,6 +40,7 @@ namespace Mimenia.Common
         /// <param name="_hostSmtp">Servidor SMTP para ser utilizado no envio.</param>
         /// <param name="_portaSmpt">Porta SMTP para ser utilizado no envio.</param>
         /// <param name="_anexos">Array com a lista de arquivos para anexar ao e-mail (passar o caminho completo dos arquivos).</param>
+        [MethodImpl(MethodImplOptions.Synchronized)]
         public static void EnviarEmail(string _emailFrom, string[] _emailsTo, string[] _emailsCc, string[] _emailsBcc,
                                         string _assunto, string _texto, bool _textoHtml, string _usuarioSmtp, string _senhaSmtp,
                                         bool _smtpSsl, string _hostSmtp, int _portaSmpt, string[] _anexos)
@@ -61,15 +63,13 @@ namespace Mimenia.Common
             //enquanto estiver enviando um e-mail, fará o looping. Quando concluir a thread onmpletecallback irá mudar o status
             while (mailSent == StatusEnvio.Enviando)
             {
-                // TimeSpan.Minutes is only the minutes part, which runs 0–59, so a wait of an hour
-                // or more shows a small value again.
                 span = DateTime.Now.Subtract(horarioInicioEspera);
-                if (span.Minutes >= tempoTimeoutEnvioEmail)
+                if (span.TotalMinutes >= tempoTimeoutEnvioEmail)
                 {
                     mailSent = StatusEnvio.Falha;
                     // The state is set to Falha before cancelling, and the loop exits on the next
                     // test.
-                    smtp.SendAsyncCancel();
+                    smtp?.SendAsyncCancel();
                 }
                 else
                 {
@@ -142,10 +142,10 @@ namespace Mimenia.Common
                 // A new SmtpClient is made for each send, so each handler is attached once to its
                 // own client.
                 smtp.SendCompleted += new SendCompletedEventHandler(SendCompletedCallback);
-                smtp.SendAsync(mail, _assunto);
-                // The state is set after SendAsync returns. A completion that arrives before this
-                // line would be overwritten back to Enviando.
+                // The state is set before SendAsync, so a completion that arrives at once is not
+                // overwritten back to Enviando.
                 mailSent = StatusEnvio.Enviando;
+                smtp.SendAsync(mail, _assunto);
             }
             catch (Exception)
             {
@@ -173,8 +173,8 @@ namespace Mimenia.Common
             {
                 mailSent = StatusEnvio.Falha;
             }
-            // On error the message and client are kept rather than disposed. Only a send that
-            // succeeds releases them.
+            // On error the message and its attachments are released; the client is kept. A send
+            // that succeeds releases both.
             if (e.Error != null)
             {
                 try
@@ -191,12 +191,13 @@ namespace Mimenia.Common
                 {
 
                 }
+                mail.Dispose();
                 mailSent = StatusEnvio.Falha;
             }
-            else
+            // A cancellation (by the timeout, which already set Falha and went on) stays Falha
+            // and leaves the next send's message alone.
+            else if (!e.Cancelled)
             {
-                // A cancellation without an error also reaches this branch, so it ends as Enviado
-                // and overwrites the Falha set above.
                 mail.Dispose();
                 mail = null;
                 smtp = null;

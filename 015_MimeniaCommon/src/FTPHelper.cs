@@ -206,10 +206,10 @@ namespace Mimenia.Common
                 int contentLen;
 
                 // Abrimos o arquivo em um FileStream
-                FileStream fs = fileInf.OpenRead();
+                using FileStream fs = fileInf.OpenRead();
 
                 // Pegamos a stream de requisição
-                Stream strm = reqFTP.GetRequestStream();
+                using Stream strm = reqFTP.GetRequestStream();
 
                 // Lemos o arquivo do inicio do buffer e colocamos o conteúdo em um FileStream
                 contentLen = fs.Read(buff, 0, buffLength);
@@ -317,11 +317,11 @@ namespace Mimenia.Common
                     this.DeletaArquivoDownload = "N";
 
                 //criando o arquivo local
-                FileStream arquivoTemp = new FileStream(caminhoArquivoLocal, FileMode.Create);
+                using FileStream arquivoTemp = new FileStream(caminhoArquivoLocal, FileMode.Create);
 
                 //cria conexão FTP
                 FtpWebRequest reqFTP;
-                reqFTP = (FtpWebRequest)FtpWebRequest.Create(new Uri("ftp://" + this._enderecoFTP + "/" + this._arquivoDownload));
+                reqFTP = (FtpWebRequest)FtpWebRequest.Create(new Uri((this._enderecoFTP.StartsWith("ftp") ? "" : "ftp://") + this._enderecoFTP + "/" + this._arquivoDownload));
 
                 reqFTP.Method = WebRequestMethods.Ftp.DownloadFile;
                 reqFTP.UseBinary = true;
@@ -333,10 +333,10 @@ namespace Mimenia.Common
                 if (this._usuarioFTP != "" && this._usuarioFTP != null)
                     reqFTP.Credentials = new NetworkCredential(this._usuarioFTP, this._senhaFTP);
 
-                FtpWebResponse respFTP = (FtpWebResponse)reqFTP.GetResponse();
+                using FtpWebResponse respFTP = (FtpWebResponse)reqFTP.GetResponse();
 
                 //lê o object 
-                Stream objectpStream = respFTP.GetResponseStream();
+                using Stream objectpStream = respFTP.GetResponseStream();
                 long tamanho = respFTP.ContentLength;
 
                 int tamanhobuffer = 2048;
@@ -428,7 +428,7 @@ namespace Mimenia.Common
                     throw new Exception(msgRet);
                 }
 
-                reqFTP = (FtpWebRequest)FtpWebRequest.Create(new System.Uri("ftp://" + this._enderecoFTP + "/" + this._arquivoDownload));
+                reqFTP = (FtpWebRequest)FtpWebRequest.Create(new System.Uri((this._enderecoFTP.StartsWith("ftp") ? "" : "ftp://") + this._enderecoFTP + "/" + this._arquivoDownload));
                 reqFTP.UseBinary = true;
                 reqFTP.UsePassive = this._modoPassivo;
 
@@ -442,7 +442,8 @@ namespace Mimenia.Common
 
                 // Each line of the ListDirectory response is one entry name; blank lines are
                 // skipped by the caller.
-                StreamReader streamReader = new StreamReader(reqFTP.GetResponse().GetResponseStream());
+                using WebResponse response = reqFTP.GetResponse();
+                using StreamReader streamReader = new StreamReader(response.GetResponseStream());
 
                 string line = streamReader.ReadLine();
 
@@ -510,7 +511,7 @@ namespace Mimenia.Common
                     throw new Exception(msgRet);
                 }
 
-                reqFTP = (FtpWebRequest)FtpWebRequest.Create(new System.Uri("ftp://" + this._enderecoFTP + "/" + this._arquivoDownload));
+                reqFTP = (FtpWebRequest)FtpWebRequest.Create(new System.Uri((this._enderecoFTP.StartsWith("ftp") ? "" : "ftp://") + this._enderecoFTP + "/" + this._arquivoDownload));
                 reqFTP.UseBinary = true;
                 reqFTP.UsePassive = this._modoPassivo;
 
@@ -563,6 +564,8 @@ namespace Mimenia.Common
         /// <returns>Retorna o status da operação indicando True ou False</returns>
         public Boolean ReceberListadeArquivos(ref String msgRet)
         {
+            // Each download sets ArquivoDownload to the file's name; the listed pattern is put back at the end.
+            String arquivosLista = this._arquivoDownload;
             try
             {
                 //verificando se os parametros foram informados
@@ -659,6 +662,10 @@ namespace Mimenia.Common
 
                 return false;
             }
+            finally
+            {
+                this._arquivoDownload = arquivosLista;
+            }
         }
 
         /// <summary>
@@ -672,8 +679,8 @@ namespace Mimenia.Common
             try
             {
                 FtpWebRequest reqFTP;
-                // Like the download, the scheme is always prepended to the address.
-                String EnderecoFTP = "ftp://" + this._enderecoFTP + "/" + fileName;
+                // Like the upload, the scheme is prepended only when the address lacks it.
+                String EnderecoFTP = (this._enderecoFTP.StartsWith("ftp") ? "" : "ftp://") + this._enderecoFTP + "/" + fileName;
 
                 reqFTP = (FtpWebRequest)WebRequest.Create(new System.Uri(EnderecoFTP));
                 reqFTP.UseBinary = true;

@@ -67,7 +67,7 @@ namespace Mimenia.Common
 
 
             }
-            catch (Exception) {     return 0;}
+            catch (Exception erro) {     throw erro;}
         }
 
 
@@ -165,7 +165,7 @@ namespace Mimenia.Common
                     DbCommand dbCommand = db.GetStoredProcCommand(storedProcedure);
                     db.AddInParameter(dbCommand, "IN_LOG_GERADOR_ID", DbType.Int64, DBHelper.ToInt64(logGeradorId));
                     db.AddInParameter(dbCommand, "IN_TAB_STATUS_JOB_ID", DbType.Int32, DBHelper.ToInt32(tabStatusJobId));
-                    db.ExecuteReader(dbCommand);
+                    db.ExecuteNonQuery(dbCommand);
                     connection.Close();
                 }
             }

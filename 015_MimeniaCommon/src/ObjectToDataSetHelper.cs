@@ -158,7 +158,7 @@ namespace Mimenia.Common
                         // objects found while filling must come from those same types.
                         rows = new object[totalPropriedades];
                         i = 0;
-                        PreencherLinhas(objetoBE, rows, propriedades2, tipos, i);
+                        PreencherLinhas(objetoBE, rows, propriedades2, tipos, dt, tipo2);
                         dt.Rows.Add(rows);
                         numLinha++;
                     }
@@ -183,8 +183,9 @@ namespace Mimenia.Common
         /// <param name="rows">Datarow com a relação de atributos necessários para receber os valores.</param>
         /// <param name="piColl">Lista de coleção informada para transformar em DataSet.</param>
         /// <param name="tipos">Tipo do objeto que está na coleção no qual será trabalhado.</param>
-        /// <param name="i">Variavel temporária para controle.</param>
-        private static void PreencherLinhas(object objetoBE, object[] rows, PropertyInfo[] piColl, ArrayList tipos, int i)
+        /// <param name="dt">Tabela cujas colunas (nome do atributo seguido do nome do tipo) recebem os valores.</param>
+        /// <param name="tipo">Tipo da lista que corresponde ao objeto e dá nome às colunas.</param>
+        private static void PreencherLinhas(object objetoBE, object[] rows, PropertyInfo[] piColl, ArrayList tipos, DataTable dt, Type tipo)
         {
             object valor;
             object objetoAux;
@@ -201,26 +202,24 @@ namespace Mimenia.Common
                     || pi.PropertyType == typeof(decimal)
                     || pi.PropertyType.BaseType == typeof(Enum))
                 {
-                    valor = pi.GetValue(objetoBE, null);
-                    if (pi.PropertyType == typeof(DateTime) && (DateTime)pi.GetValue(objetoBE, null) == DateTime.MinValue)
+                    valor = objetoBE == null ? System.DBNull.Value : pi.GetValue(objetoBE, null);
+                    if (pi.PropertyType == typeof(DateTime) && valor.Equals(DateTime.MinValue))
                     {
                         valor = System.DBNull.Value;
                     }
-                    // i is passed by value, so the index advanced inside a nested call is not
-                    // returned to the caller. Values that follow a nested object are written from
-                    // the caller's own index.
-                    rows[i++] = valor;
+                    // Each value goes to the column named after the property and its type, so the
+                    // values that follow a nested object keep their own columns.
+                    rows[dt.Columns.IndexOf(pi.Name + tipo.Name)] = valor;
                 }
                 else
                     if (tipos.Contains(pi.PropertyType))
                     {
-                        // A null nested object makes GetType throw, which stops the whole
-                        // conversion.
-                        objetoAux = pi.GetValue(objetoBE, null);
-                        Type tipoObj = objetoAux.GetType();
+                        // A null nested object leaves its columns empty.
+                        objetoAux = objetoBE == null ? null : pi.GetValue(objetoBE, null);
+                        Type tipoObj = pi.PropertyType;
                         PropertyInfo[] piObj = tipoObj.GetProperties();
 
-                        PreencherLinhas(objetoAux, rows, piObj, tipos, i);
+                        PreencherLinhas(objetoAux, rows, piObj, tipos, dt, tipoObj);
                     }
             }
         }

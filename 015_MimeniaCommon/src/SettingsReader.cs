@@ -21,8 +21,8 @@ namespace Mimenia.Common
         /// <returns>Valor da chave</returns>
 		public static string GetKeyValue(string sectionName, string keyName)
 		{
-			// Errors come back as readable text in place of the value, so callers cannot tell a
-			// failure from a real value. A missing key in an existing section returns null.
+			// Errors are thrown as MimeniaConfigException with a readable message. A missing key in
+			// an existing section returns null.
 			try
 			{
 				// Pega a lista de chaves/valores do arquivo de configurações
@@ -36,14 +36,14 @@ namespace Mimenia.Common
 			catch (NullReferenceException e)
 			{
                 // LogApplicationError throws when Mimenia.Common.ApplicationName is missing, so
-                // this path can throw instead of returning the message.
+                // this path can throw its error instead of the message.
                 LogExceptionHelper.LogApplicationError(e, ConfigurationManager.AppSettings["Mimenia.Common.ApplicationName"]);
-				return "Seção '" + sectionName + "' não existe no arquivo de configuração!";
+				throw new MimeniaConfigException("Seção '" + sectionName + "' não existe no arquivo de configuração!");
             }
 			catch (Exception e)
 			{
                 LogExceptionHelper.LogApplicationError(e, ConfigurationManager.AppSettings["Mimenia.Common.ApplicationName"]);
-				return "Problemas com o arquivo de configuração!";
+				throw new MimeniaConfigException("Problemas com o arquivo de configuração!");
 			}
 		}
 
@@ -55,7 +55,7 @@ namespace Mimenia.Common
         /// <returns>Valor da chave</returns>
         public static string GetKeyValue(string keyName)
         {
-            // A missing key makes GetValue throw, and the key name is returned inside the error
+            // A missing key makes GetValue throw, and the key name is thrown inside the error
             // text.
             try
             {
@@ -64,7 +64,7 @@ namespace Mimenia.Common
             }
             catch (Exception)
             {
-                return "Problemas com o arquivo de configuração!, chave : " + keyName + "!";
+                throw new MimeniaConfigException("Problemas com o arquivo de configuração!, chave : " + keyName + "!");
             }
         }
 
@@ -98,6 +98,10 @@ namespace Mimenia.Common
                 LogExceptionHelper.LogApplicationError(e, ConfigurationManager.AppSettings["Mimenia.Common.ApplicationName"]);
                 throw new MimeniaConfigException("Seção '" + sectionName + "' não existe no arquivo de configuração!");
             }
+			catch (MimeniaConfigException)
+			{
+				throw;
+			}
 			catch (Exception ex)
 			{
                 LogExceptionHelper.LogApplicationError(ex, ConfigurationManager.AppSettings["Mimenia.Common.ApplicationName"]);

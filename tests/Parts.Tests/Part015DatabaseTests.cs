@@ -2,6 +2,7 @@ using System;
 using System.Linq;
 using MySqlConnector;
 using Newtonsoft.Json;
+using Mimenia.Common;
 using Xunit;
 
 namespace Parts.Tests
@@ -83,7 +84,14 @@ namespace Parts.Tests
             MariaDb.Scalar("REPLACE INTO LOG_GERADOR (LOG_GERADOR_ID, FUNCAO_ID, TAB_STATUS_JOB_ID, TXT_QUERY) VALUES (4590, 4590, 1, '2024__SP__01/03/2024')");
             Assert.Equal(4590, HostCall.Run(helper, "BuscarLogGerador", "4590")["Return"]);
             Assert.Equal(new[] { "2024", "SP", "01/03/2024" }, ((Array)HostCall.Run(helper, "LerTxtQuery", "4590")["Return"]).Cast<string>());
-            HostCall.Run(helper, "AtualizaLogGerador", "4590", "OK");
+            // A pool of two connections: the update's own and the procedure's, each given back.
+            LogGeradorHelper.DatabaseSettings = new DatabaseSettings { ConnectionString = MariaDb.Cs + ";Maximum Pool Size=2;Connection Timeout=3" };
+            try
+            {
+                HostCall.Run(helper, "AtualizaLogGerador", "4590", "PROCESSANDO");
+                HostCall.Run(helper, "AtualizaLogGerador", "4590", "OK");
+            }
+            finally { LogGeradorHelper.DatabaseSettings = null; }
             Assert.Equal(4, MariaDb.Scalar("SELECT TAB_STATUS_JOB_ID FROM LOG_GERADOR WHERE LOG_GERADOR_ID = 4590"));
             Assert.Equal(0, HostCall.Run(helper, "BuscarLogGerador", "4590")["Return"]);
         }

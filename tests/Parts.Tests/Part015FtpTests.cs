@@ -25,13 +25,14 @@ namespace Parts.Tests
         }
 
         [Theory]
-        [InlineData(false)]
-        [InlineData(true)]
-        public void ReceberArquivo_brings_the_file_and_deletes_it_there(bool ssl)
+        [InlineData(false, "")]
+        [InlineData(true, "")]
+        [InlineData(false, "ftp://")]
+        public void ReceberArquivo_brings_the_file_and_deletes_it_there(bool ssl, string scheme)
         {
             string remote = Path.Combine(ServerFolder(false), Prefix + ".txt");
             File.WriteAllText(remote, "quinze " + Prefix);
-            Assert.Equal("", Call("ReceberArquivo", ssl, "ArquivoDownload=" + Prefix + ".txt", "DeletaArquivoDownload=S")["msgRet"]);
+            Assert.Equal("", Call("ReceberArquivo", ssl, "ArquivoDownload=" + Prefix + ".txt", "DeletaArquivoDownload=S", "EnderecoFTP=" + scheme + Address(false, ssl ? 2990 : 2121))["msgRet"]);
             Assert.Equal("quinze " + Prefix, File.ReadAllText(Path.Combine(Local, Prefix + ".txt")));
             Assert.False(File.Exists(remote));
         }

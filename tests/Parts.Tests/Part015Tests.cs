@@ -71,6 +71,7 @@ namespace Parts.Tests
             Assert.Equal(0M, DBHelper<decimal>.Null(DBNull.Value));
             Assert.Equal("", DBHelper<string>.Null(DBNull.Value));
             Assert.Equal(7, DBHelper<int>.Null(7));
+            Assert.False(DBHelper<bool>.Null(DBNull.Value));
             Assert.Null(DBHelper.Null(0));
             Assert.Null(DBHelper.Null(""));
             Assert.Null(DBHelper.Null(DateTime.MinValue));
@@ -115,28 +116,35 @@ namespace Parts.Tests
             public int Id { get; set; }
             public DateTime Data { get; set; }
             public Item Item { get; set; }
+            public string Obs { get; set; }
         }
 
         [Fact]
         public void ObjectToDataSet_converts_list_with_nested_object()
         {
-            var pedidos = new[] { new Pedido { Id = 1, Data = new DateTime(2010, 1, 13), Item = new Item { Codigo = 7, Valor = 2.5M } },
-                                  new Pedido { Id = 2, Item = new Item { Codigo = 8, Valor = 3M } } };
+            var pedidos = new[] { new Pedido { Id = 1, Data = new DateTime(2010, 1, 13), Item = new Item { Codigo = 7, Valor = 2.5M }, Obs = "urgente" },
+                                  new Pedido { Id = 2, Obs = "sem item" } };
             DataTable dt = ObjectToDataSetHelper.Convert(pedidos, new ArrayList { typeof(Pedido), typeof(Item) }).Tables[0];
-            Assert.Equal(new[] { "IdPedido", "DataPedido", "CodigoItem", "ValorItem" }, dt.Columns.Cast<DataColumn>().Select(c => c.ColumnName));
-            Assert.Equal(new object[] { 1, new DateTime(2010, 1, 13), 7, 2.5M }, dt.Rows[0].ItemArray);
-            Assert.Equal(new object[] { 2, DBNull.Value, 8, 3M }, dt.Rows[1].ItemArray);
-            Assert.Equal(new[] { "Id", "Data" }, ObjectToDataSetHelper.Convert(pedidos, typeof(Pedido)).Tables[0].Columns.Cast<DataColumn>().Select(c => c.ColumnName));
+            Assert.Equal(new[] { "IdPedido", "DataPedido", "ObsPedido", "CodigoItem", "ValorItem" }, dt.Columns.Cast<DataColumn>().Select(c => c.ColumnName));
+            Assert.Equal(new object[] { 1, new DateTime(2010, 1, 13), "urgente", 7, 2.5M }, dt.Rows[0].ItemArray);
+            Assert.Equal(new object[] { 2, DBNull.Value, "sem item", DBNull.Value, DBNull.Value }, dt.Rows[1].ItemArray);
+            Assert.Equal(new[] { "Id", "Data", "Obs" }, ObjectToDataSetHelper.Convert(pedidos, typeof(Pedido)).Tables[0].Columns.Cast<DataColumn>().Select(c => c.ColumnName));
         }
 
         [Theory]
         [InlineData("BackOffice", "Mimenia.Common.ApplicationName")]
-        [InlineData("Problemas com o arquivo de configuração!, chave : Inexistente!", "Inexistente")]
         [InlineData("Homologacao", "MimeniaCommon", "Ambiente")]
-        [InlineData("Seção 'Inexistente' não existe no arquivo de configuração!", "Inexistente", "Ambiente")]
         public void SettingsReader_reads_host_config(string esperado, params string[] args)
         {
             Assert.Equal(esperado, HostCall.Run("Mimenia.Common.SettingsReader", "GetKeyValue", args)["Return"]);
+        }
+
+        [Theory]
+        [InlineData("Problemas com o arquivo de configuração!, chave : Inexistente!", "Inexistente")]
+        [InlineData("Seção 'Inexistente' não existe no arquivo de configuração!", "Inexistente", "Ambiente")]
+        public void SettingsReader_throws_what_is_missing(string mensagem, params string[] args)
+        {
+            Assert.Equal(mensagem, Assert.Throws<MimeniaConfigException>(() => HostCall.Run("Mimenia.Common.SettingsReader", "GetKeyValue", args)).Message);
         }
 
         [Fact]
