@@ -209,11 +209,11 @@ namespace OBLEVIO
                 clausulaSql.AppendLine("Select    " + nomeCampo);
                 clausulaSql.AppendLine("From  " + nomeTabela);
                 if (!string.IsNullOrWhiteSpace(nomeCampoId))
-                    clausulaSql.AppendLine("Where    " + nomeCampoId + " = " + registroId);
+                    clausulaSql.AppendLine("Where    " + nomeCampoId + " = ?registroId?");
                 if (!string.IsNullOrWhiteSpace(filtroSql))
                     clausulaSql.AppendLine((string.IsNullOrWhiteSpace(nomeCampoId) ? "Where   " : "And    ") + filtroSql);
 
-                var returnQuery = new GenericDAO(conectadb, null).QueryFirst(clausulaSql.ToString()) as IDictionary<string, object>;
+                var returnQuery = new GenericDAO(conectadb, null).Query(clausulaSql.ToString(), new { registroId }).FirstOrDefault() as IDictionary<string, object>;
                 if (returnQuery == null || returnQuery.Count == 0)
                     throw new ExceptionSig("Pesquisa não encontrou nenhuma ocorrência");
 
@@ -250,7 +250,7 @@ namespace OBLEVIO
                 StringBuilder Sql = new StringBuilder();
                 if (!string.IsNullOrWhiteSpace(conteudoCampo))
                 {
-                    Sql.AppendLine("Select   Contador = Count(*)");
+                    Sql.AppendLine("Select   Count(*) Contador");
                     Sql.AppendLine("From     " + nomeTabela1 + ", " + nomeTabela2);
                     Sql.AppendLine("Where    " + nomeCampoJoin);
                     Sql.AppendLine("And      " + nomeCampo + " Like '" + conteudoCampo + "%'");

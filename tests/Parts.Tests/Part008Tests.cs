@@ -65,6 +65,8 @@ namespace Parts.Tests
         [InlineData("Pesquisa não encontrou nenhuma ocorrência que atenda ao conteúdo informado para o campo Funcao.", "gBusca_Geral_Titulo", new[] { Mssql, "1", "7", "SQLSERVER", "BO", "PARTICUL_FUNCAO", "DESCRICAO", "PARTICUL_FUNCAO_ID", "", "", "xx", "Funcao" })]
         [InlineData("Pesquisa não encontrou nenhuma ocorrência", "gBusca_Geral_Id", new[] { Odbc, "1", "7", "MYSQL", "BO", "PESSOA", "NOME", "PESSOA_ID", "99", "" })]
         [InlineData("Pesquisa não encontrou nenhuma ocorrência.", "gBusca_Geral_Mais_Colunas", new[] { Odbc, "1", "7", "MYSQL", "BO", "PESSOA", "NOME", "PESSOA_ID", "", "", "zz", "[\"NOME\"]", "[\"\"]", "1" })]
+        [InlineData("Não encontramos nenhum dado para essa pesquisa", "gBusca_Geral_Join", new[] { Odbc, "1", "7", "MYSQL", "BO", "PARTICUL_FUNCAO", "GRUPO_USUARIO_PARTICUL", "DESCRICAO",
+            "PARTICUL_FUNCAO.PARTICUL_FUNCAO_ID = GRUPO_USUARIO_PARTICUL.PARTICUL_FUNCAO_ID", "PARTICUL_FUNCAO.PARTICUL_FUNCAO_ID", "GRUPO_USUARIO_PARTICUL_ID", "GRUPO_USUARIO_ID = 5", "", "zz" })]
         [InlineData("Não foi possível identificar seu usuário. Faça o logon novamente", "gBusca_Geral", new[] { Odbc, "1", "", "MYSQL", "BO", "PESSOA", "NOME", "PESSOA_ID", "", "", "acme" })]
         public void Search_without_result_gives_its_message(string message, string method, string[] args)
         {
@@ -78,6 +80,7 @@ namespace Parts.Tests
         {
             var r = Ger("gBusca_Geral_Id", Odbc, "1", "7", "MYSQL", "BO", "PESSOA", "NOME", "PESSOA_ID", "3", "");
             Assert.Equal("JOAO DA SILVA", r["conteudoCampo"]);
+            Assert.Equal("2", Ger("gBusca_Geral_Id", Odbc, "1", "7", "MYSQL", "BO", "TAB_UF", "TAB_UF_ID", "UF_NOME", "Bahia", "")["conteudoCampo"]);
         }
 
         [Fact]
