@@ -63,8 +63,8 @@ namespace E045LAC
         public new void Dispose()
         {
             // Não altere este código. Coloque o código de limpeza no Dispose(bool disposing) acima.
-            Dispose(true);
-            GC.SuppressFinalize(this);
+            // The ServicedComponent's own Dispose releases the COM+ object and calls Dispose(true).
+            base.Dispose();
         }
     }
 }

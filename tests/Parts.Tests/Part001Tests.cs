@@ -33,7 +33,10 @@ namespace Parts.Tests
         [Fact]
         public void ConsultaLiberacaoId_gives_the_approval_or_a_blank_one_and_a_message()
         {
-            Assert.Contains(Names, JsonConvert.SerializeObject(HostCall.Run(Lac, "ConsultaLiberacaoId", MariaDb.Cs, "ORACLE", "5", "4501")["Return"]));
+            var liberacao = HostCall.Run(Lac, "ConsultaLiberacaoId", MariaDb.Cs, "ORACLE", "5", "4501")["Return"];
+            Assert.Contains(Names, JsonConvert.SerializeObject(liberacao));
+            // The same approval loaded again is the same key.
+            Assert.Single(new System.Collections.Generic.HashSet<object> { liberacao, HostCall.Run(Lac, "ConsultaLiberacaoId", MariaDb.Cs, "SQLSERVER", "5", "4501")["Return"] });
             var r = HostCall.Run(Lac, "ConsultaLiberacaoId", MariaDb.Cs, "SQLSERVER", "5", "4599");
             Assert.Contains("\"Id\":0,", JsonConvert.SerializeObject(r["Return"]));
             Assert.Equal("Não foi possível efetuar a consulta.", r["outMsgRet"]);

@@ -29,12 +29,11 @@ namespace E045LAC.BusinessEntity
         }
 
         /// <summary>
-        /// This stays reference-based, so two equal Liberacao objects can hash differently.
-        /// Hash-based sets and dictionaries will not treat them as duplicates.
+        /// Follows Equals: equal Liberacao objects (same Id) hash alike.
         /// </summary>
         public override int GetHashCode()
         {
-            return base.GetHashCode();
+            return this.Id.GetHashCode();
         }
 
         /// <summary>
