@@ -44,10 +44,11 @@ namespace RALTAVAN
                     // being enumerated.
                     string[] sessionKeys = session.Contents.Cast<string>().ToArray();
 
-                    // Removals run on up to 50 threads at once against the same session object.
+                    // Removals run one at a time: the session's collection is not safe for
+                    // concurrent changes.
                     Parallel.ForEach(
                     sessionKeys, 
-                    new ParallelOptions { MaxDegreeOfParallelism = 50 },
+                    new ParallelOptions { MaxDegreeOfParallelism = 1 },
                     delegate (string sessionName) {
                         if (sessionName.IndexOf(texto, StringComparison.InvariantCultureIgnoreCase) > -1)
                         {
