@@ -136,8 +136,8 @@ namespace E050INTEGRACLIENTE
                             if (msgRet == "True")
                             {
                                 hasError = true;
-                                msgRet = "";
                             }
+                            msgRet = "";
                             break;
                         // Stops at the first error description that follows HasError "True".
                         // Outputs read before it stay filled and the rest stay empty.
@@ -227,7 +227,7 @@ namespace E050INTEGRACLIENTE
                                     }
                                     else
                                     {       //PF
-                                        if (strretorno.ToUpper() == "CANCELADA" || strretorno.ToUpper() == "PENDENTE DEREGULARIZAÇÃO" || strretorno.ToUpper() == "SUSPENSA" || strretorno.ToUpper() == "NULA")
+                                        if (strretorno.ToUpper() == "CANCELADA" || strretorno.ToUpper() == "PENDENTE DE REGULARIZAÇÃO" || strretorno.ToUpper() == "SUSPENSA" || strretorno.ToUpper() == "NULA")
                                         {
                                             msgRet = "A Situação cadastral do seu CPF está " + strretorno.ToLower() + ", não será possível carregar os dados. ";
                                             codRetorno = 10;
@@ -459,8 +459,8 @@ namespace E050INTEGRACLIENTE
                             if (msgRet == "True")
                             {
                                 hasError = true;
-                                msgRet = "";
                             }
+                            msgRet = "";
                             break;
                         case "ErrorDesc":
                             if (hasError)
@@ -547,7 +547,7 @@ namespace E050INTEGRACLIENTE
                                     {
                                         if (strretorno.Length < 9)
 	                                    {
-                                            if (strretorno.Substring(0,4).ToUpper() != "ATIV")
+                                            if (!strretorno.ToUpper().StartsWith("ATIV"))
                                             {
                                                 msgRet = "A Situação cadastral do seu CNPJ não está ativa, não será possível carregar os dados. ";
                                                 codRetorno = 10;
@@ -567,14 +567,14 @@ namespace E050INTEGRACLIENTE
                                         {
                                             if (strretorno.Substring(0,4).ToUpper() != "ATIV" && strretorno.Substring(0,9).ToUpper() != "HABILITAD")
                                             {
-                                                msgRet = "A Situação cadastral do seu CNPJ não está ativa, não será possível carregar os dados. ";
+                                                msgRet = "A Situação cadastral do seu CPF não está ativa, não será possível carregar os dados. ";
                                                 codRetorno = 10;
                                                 return codRetorno;
                                             }
                                         }
-                                        else if (strretorno.Substring(0,4).ToUpper() != "ATIV")
+                                        else if (!strretorno.ToUpper().StartsWith("ATIV"))
                                         {
-                                            msgRet = "A Situação cadastral do seu CNPJ não está ativa, não será possível carregar os dados. ";
+                                            msgRet = "A Situação cadastral do seu CPF não está ativa, não será possível carregar os dados. ";
                                             codRetorno = 10;
                                             return codRetorno;
                                         }

@@ -12,6 +12,7 @@ namespace Parts.Tests
         {
             var r = HostCall.Run(ProgId, "ConsultaWSCliente", "CHAVE", "99888777000199", "PJ", "11222333000181", "SP", "N", "");
             Assert.Equal(0, r["Return"]);
+            Assert.Equal("", r["msgRet"]);
             Assert.Equal("METALURGICA EXEMPLO LTDA", r["razaoSocial"]);
             Assert.Equal("2539-0/01", r["codDescAtivPrinc"]);
             Assert.Equal("13010000", r["cep"]);
@@ -27,12 +28,14 @@ namespace Parts.Tests
             Assert.Equal("D4E5F6", r["codigo_Consulta_Srfb"]);
         }
 
-        [Fact]
-        public void ConsultaWSCliente_refused_status_returns_10()
+        [Theory]
+        [InlineData("PJ", "55666777000130", "RJ", "", "CNPJ está baixada")]
+        [InlineData("PF", "98765432100", "", "03/04/1975", "CPF está pendente de regularização")]
+        public void ConsultaWSCliente_refused_status_returns_10(string pjpf, string documento, string uf, string nascimento, string situacao)
         {
-            var r = HostCall.Run(ProgId, "ConsultaWSCliente", "CHAVE", "99888777000199", "PJ", "55666777000130", "RJ", "N", "");
+            var r = HostCall.Run(ProgId, "ConsultaWSCliente", "CHAVE", "99888777000199", pjpf, documento, uf, "N", nascimento);
             Assert.Equal(10, r["Return"]);
-            Assert.Equal("A Situação cadastral do seu CNPJ está baixada, não será possível carregar os dados. ", r["msgRet"]);
+            Assert.Equal("A Situação cadastral do seu " + situacao + ", não será possível carregar os dados. ", r["msgRet"]);
         }
 
         [Theory]
