@@ -132,8 +132,8 @@ namespace E047CCE
         private bool disposedValue;
 
         /// <summary>
-        /// This override only sets a flag. It releases no resources and does not call the
-        /// ServicedComponent base Dispose.
+        /// This override only sets a flag; the ServicedComponent's Dispose, called by Dispose()
+        /// below, releases the COM+ object and calls it.
         /// </summary>
         protected override void Dispose(bool disposing)
         {
@@ -145,8 +145,7 @@ namespace E047CCE
 
         public void Dispose()
         {
-            Dispose(disposing: true);
-            GC.SuppressFinalize(this);
+            base.Dispose();
         }
         #endregion
     }

@@ -60,9 +60,8 @@ namespace E047CCE.Repository
             using (IDbConnection connection = base.GetConnection())
             {
                 var parametrosDactewebUrl = ParametroHelper(new int[] { 2001059 });
-                // FirstOrDefault().Value throws when ParametroHelper returns no entry for 2001059,
-                // so a missing parameter fails the whole lookup.
-                urlDacteWeb = parametrosDactewebUrl.FirstOrDefault().Value;
+                // A missing parameter 2001059, or a failed lookup (null), leaves the URL empty.
+                urlDacteWeb = parametrosDactewebUrl?.FirstOrDefault().Value;
 
                 // Dapper splits each row at Indic_Ambiente_Sefaz. Columns before it map to
                 // Documento, and that column plus everything after it are read dynamically. Only
