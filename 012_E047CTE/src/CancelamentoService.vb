@@ -75,15 +75,15 @@ Public Class CancelamentoService
             Exit Function
         End If
 
-        ' The reply is read by position (code, description, protocol, date), each from its node's
-        ' first child, outside the Try.
-        outVntCodigoRetorno = oXMLDocOut.ChildNodes(0).ChildNodes(0).InnerText
-        outVntDescricao = oXMLDocOut.ChildNodes(1).ChildNodes(0).InnerText
+        ' The reply is read by position (code, description, protocol, date), each node's text
+        ' ("" when empty), outside the Try.
+        outVntCodigoRetorno = oXMLDocOut.ChildNodes(0).InnerText
+        outVntDescricao = oXMLDocOut.ChildNodes(1).InnerText
 
         ' The code text is compared as a number, so "0" or "00" means success.
         If Trim(outVntCodigoRetorno) = 0 Then
-            outVntNumProtocoloCancelamento = oXMLDocOut.ChildNodes(2).ChildNodes(0).InnerText
-            outVntDataCancelamento = oXMLDocOut.ChildNodes(3).ChildNodes(0).InnerText
+            outVntNumProtocoloCancelamento = oXMLDocOut.ChildNodes(2).InnerText
+            outVntDataCancelamento = oXMLDocOut.ChildNodes(3).InnerText
         Else
             outVntNumProtocoloCancelamento = ""
             outVntDataCancelamento = ""

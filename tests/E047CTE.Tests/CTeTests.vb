@@ -73,7 +73,7 @@ Public Class CTeTests
     <Fact>
     Public Sub GravaCartaDeCorrecaoEConsultaDeVolta()
         Dim docto = CStr(Date.Now.Ticks Mod 1000000000)
-        Dim r = Chamar("gGrava_CCe", "7", "2", "Correção do tomador", docto, "0",
+        Dim r = Chamar("gGrava_CCe", "7", "2", "Correção do tomador", docto, "1",
                        "[[""" & docto & """,""1"",""ide"",""xObs"","""",""Frete pago pelo remetente"","""","""",""Frete a pagar""]]", "")
         Assert.Equal(0, r("Return"))
         r = Chamar("gConsulta_CCe", "7", docto, "", "", "")
@@ -82,5 +82,6 @@ Public Class CTeTests
         Assert.Equal({docto, "ide", "xObs", "", "Frete pago pelo remetente", "7", "Frete a pagar"},
                      {cce(0, 0), cce(2, 0), cce(3, 0), cce(4, 0), cce(5, 0), cce(7, 0), cce(8, 0)})
         Assert.NotEmpty(CStr(cce(1, 0)))
+        Assert.Equal(10, Chamar("gConsulta_CCe", "7", "doc" & docto, "", "", "")("Return"))
     End Sub
 End Class

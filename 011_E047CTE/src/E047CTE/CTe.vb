@@ -286,6 +286,12 @@ Public Class CTe
             Return vntRetorno
         End Try
 
+        If retValue Is Nothing Then
+            outVntCodigoRetorno = 10
+            outVntDescricao = "Ocorreu um erro ao tentar fazer a inutilização. Não houve retorno no acesso ao webservice"
+            Return vntRetorno
+        End If
+
         ' The reply uses the same layout as the cancellation reply: children 0 to 3 hold code,
         ' description, protocol and date.
         outVntCodigoRetorno = retValue.ChildNodes.Item(0).ChildNodes.Item(0).InnerText
@@ -321,7 +327,7 @@ Public Class CTe
 
             Dim entradaConsulta As WebServiceCte.EventoConsultarIN
             entradaConsulta = New WebServiceCte.EventoConsultarIN
-            ' A non-numeric id throws here, and the Catch still leads to a 0 return.
+            ' A non-numeric id throws here, and the Catch returns 10.
             entradaConsulta.DoctoTransporteId = Integer.Parse(inVntDoctoTransporteId)
             entradaConsulta.TipoEventoCteId = 2
 
@@ -366,10 +372,11 @@ Public Class CTe
         Catch ex As Exception
             ' The error text is appended to whatever the caller passed in.
             outVntMensagemRetorno = outVntMensagemRetorno + ex.Message
+            Return vntRetorno
         End Try
 
-        ' This is also reached after an exception or an empty list, so 0 does not mean events were
-        ' returned. outVntMensagemRetorno carries the failure.
+        ' This is also reached after an empty list, so 0 does not mean events were returned.
+        ' outVntMensagemRetorno then says so.
         vntRetorno = 0
         gConsulta_CCe = vntRetorno
     End Function
@@ -400,10 +407,9 @@ Public Class CTe
             meuEvento.UsuarioId = Integer.Parse(inVntUsuarioId)
 
             Dim intQtdeCCe As Integer = Integer.Parse(inVntQtdeCCe)
-            ' The bound given is the upper bound, so the array has intQtdeCCe + 1 slots. With a
-            ' count of 2 and two corrections, slot 2 stays Nothing. More corrections than slots
-            ' raise IndexOutOfRangeException, which ends in the Catch.
-            meuEvento.ListaCorrecoes = New WebServiceCte.EventoCCe(intQtdeCCe) {}
+            ' The bound given is the upper bound, so the array has intQtdeCCe slots. More
+            ' corrections than slots raise IndexOutOfRangeException, which ends in the Catch.
+            meuEvento.ListaCorrecoes = New WebServiceCte.EventoCCe(intQtdeCCe - 1) {}
             Dim countCCe As Integer = 0
             ' Each element must itself be indexable with at least entries 0 to 8. Columns 1, 6 and
             ' 7 are not sent.
