@@ -1,7 +1,6 @@
 // Stand-in for the registry lookup service ConsultaCadastro.ConsultarCadastro(xml) that 003 calls: reads the request's
 // Parser (ReceitaFederalCNPJ, ReceitaFederalCPF, Sintegra) and documents, finds the record in DATA_DIR/cadastro.xml
-// (<Registro Parser=".." Cnpj/Cpf/Ie/Uf/dtNascto="..">, each child a field) and answers it as Key/Value pairs
-// after HasError False, or with HasError True and ErrorDesc.
+// (<Registro Parser=".." Cnpj/Cpf/Ie/Uf/dtNascto="..">, each child a field) and answers it as Key/Value pairs.
 using System.IO;
 using System.Linq;
 using System.Xml.Linq;
@@ -21,7 +20,7 @@ namespace SoapServices
             // A record matches when it is of the request's parser and each document it names equals the request's.
             var registro = XElement.Load(Path.Combine(Program.DataDir, "cadastro.xml")).Elements("Registro").FirstOrDefault(r =>
                 (string)r.Attribute("Parser") == parser && r.Attributes().All(a => a.Name == "Parser" || a.Value == Campo(a.Name.LocalName)));
-            var retorno = registro == null ? Erro("Consulta executada - Inexistente") : new XElement("ConsultaRetorno", new XElement("HasError", "False"),
+            var retorno = registro == null ? Erro("Consulta executada - Inexistente") : new XElement("ConsultaRetorno",
                 registro.Elements().Select(c => new XElement("Item", new XElement("Key", c.Name.LocalName), new XElement("Value", c.Value))));
             return Program.Result(req, retorno.ToString());
         }

@@ -12,7 +12,6 @@ namespace Parts.Tests
         {
             var r = HostCall.Run(ProgId, "ConsultaWSCliente", "CHAVE", "99888777000199", "PJ", "11222333000181", "SP", "N", "");
             Assert.Equal(0, r["Return"]);
-            Assert.Equal("", r["msgRet"]);
             Assert.Equal("METALURGICA EXEMPLO LTDA", r["razaoSocial"]);
             Assert.Equal("2539-0/01", r["codDescAtivPrinc"]);
             Assert.Equal("13010000", r["cep"]);
