@@ -176,6 +176,7 @@ namespace E066FTPNet
         private bool EnviarArquivoFtpWebRequest(ref string msgRet, string nomeArquivoUpload)
         {
             string caminhoFTP = "";
+            FileStream fs = null;
             try
             {
                 string _host;
@@ -213,7 +214,7 @@ namespace E066FTPNet
                 byte[] buff = new byte[buffLength];
                 int contentLen;
 
-                FileStream fs = infoArquivo.OpenRead();
+                fs = infoArquivo.OpenRead();
 
                 Stream strm;
 
@@ -248,6 +249,7 @@ namespace E066FTPNet
                 else
                 {
                     msgRet = "Não é possível escrever no endereço de FTP. Verifique as configurações.";
+                    strm.Close();
                     return false;
                 }
 
@@ -269,6 +271,11 @@ namespace E066FTPNet
                 msgRet += String.Format("{0} {1} || _caminhoFTP: {2} || _versaoApiFtp: {3}", e.Message, e.StackTrace, caminhoFTP, _versaoApiFtp);
                 return false;
             }
+            finally
+            {
+                if (fs != null)
+                    fs.Close();
+            }
         }
 
         /// <summary>
@@ -278,6 +285,7 @@ namespace E066FTPNet
         private bool EnviarArquivoFluentFTP(ref string msgRet, string nomeArquivoUpload)
         {
             string caminhoFTP = "";
+            FluentFTP.FtpClient client = null;
             try
             {
                 string _host;
@@ -291,7 +299,7 @@ namespace E066FTPNet
                 FileInfo infoArquivo;
                 SetarPasta(nomeArquivoUpload, out posicao, out tamanho, out _pasta, out infoArquivo);
 
-                var client = new FluentFTP.FtpClient(_host);
+                client = new FluentFTP.FtpClient(_host);
                 client.Port = _portaFTP;              
                 client.Credentials = new System.Net.NetworkCredential(_usuarioFTP, _senhaFTP);
                 client.Connect();
@@ -320,6 +328,11 @@ namespace E066FTPNet
                 msgRet = "Acesso ao envio do arquivo para o servidor FTP não disponível.";
                 msgRet += String.Format("{0} {1} || _caminhoFTP: {2} || _versaoApiFtp: {3}", e.Message, e.StackTrace, caminhoFTP, _versaoApiFtp);
                 return false;
+            }
+            finally
+            {
+                if (client != null)
+                    client.Dispose();
             }
         }
 
@@ -397,6 +410,7 @@ namespace E066FTPNet
         /// <remarks>Terminada em 15/03/2002 - Análise: 02</remarks>
         public bool ReceberArquivo(ref string msgRet)
         {
+            FileStream outputStream = null;
             try
             {
                 // Set before validation, so the port parsing below sees 21 as the default.
@@ -459,7 +473,7 @@ namespace E066FTPNet
 
                 // FileMode.Create creates or truncates the local file before the connection is
                 // opened. If the download fails later, the file can be left empty or partial.
-                FileStream outputStream = new FileStream(arquivoLocal, FileMode.Create);
+                outputStream = new FileStream(arquivoLocal, FileMode.Create);
 
                 string _host;
 
@@ -523,6 +537,7 @@ namespace E066FTPNet
                 catch (Exception ex1)
                 {
                     msgRet = "Não foi possível a conexão ao endereço de FTP. Verifique as configurações.";
+                    response.Close();
                     return false;
                 }
 
@@ -535,6 +550,7 @@ namespace E066FTPNet
                 if (!ftpStream.CanRead)
                 {
                     msgRet = "Não foi possível a leitura no endereço de FTP. Verifique as configurações.";
+                    response.Close();
                     return false;
                 }
 
@@ -569,6 +585,11 @@ namespace E066FTPNet
                 if (_usuarioInternetID == 1)
                     msgRet = msgRet + " " + ex.Message;
                 return false;
+            }
+            finally
+            {
+                if (outputStream != null)
+                    outputStream.Close();
             }
         }
 
@@ -616,9 +637,7 @@ namespace E066FTPNet
                     throw new Exception(msgRet);
                 }
 
-                // This method requires a '/' in EnderecoFTP. Without one, IndexOf gives -1 and
-                // Substring throws.
-                string _host = _enderecoFTP.Substring(0, _enderecoFTP.IndexOf("/"));
+                string _host = _enderecoFTP.IndexOf("/") > 0 ? _enderecoFTP.Substring(0, _enderecoFTP.IndexOf("/")) : _enderecoFTP;
 
                 int posicao = 0;
                 int tamanho = 0;
@@ -644,7 +663,7 @@ namespace E066FTPNet
 
                 // The folder is used as it stands, without adding a leading '/'. UriBuilder adds
                 // the path separator itself.
-                string _pasta = _enderecoFTP.Substring(posicao, tamanho - posicao);
+                string _pasta = posicao > 0 ? _enderecoFTP.Substring(posicao, tamanho - posicao) : "";
 
                 //Verificar o endereço e o caminho
                 Uri uriResult;
@@ -899,6 +918,7 @@ namespace E066FTPNet
         /// </summary>
         public bool ReceberListadeArquivosSFTP(ref string msgRet)
         {
+            Tamir.SharpSsh.jsch.Session session = null;
             try
             {
                 if (_portaFTP == 0)
@@ -931,9 +951,7 @@ namespace E066FTPNet
                 }
 
                 string _host;
-                // This path requires a '/' in EnderecoFTP. Without one, Substring throws into the
-                // outer catch.
-                _host = _enderecoFTP.Substring(0, _enderecoFTP.IndexOf("/"));
+                _host = _enderecoFTP.IndexOf("/") > 0 ? _enderecoFTP.Substring(0, _enderecoFTP.IndexOf("/")) : _enderecoFTP;
                 int posicao = 0;
                 int tamanho = 0;
                 if (_host.IndexOf(":") > 0)
@@ -955,9 +973,12 @@ namespace E066FTPNet
                 posicao += 1; //não considerar o '/', caracteres usados na separação dos dados;
                 tamanho = 0;
                 tamanho = _enderecoFTP.Length;
-                string _pasta = _enderecoFTP.Substring(posicao, tamanho - posicao);
+                string _pasta = posicao > 0 ? _enderecoFTP.Substring(posicao, tamanho - posicao) : "";
+                // Absolute, as ReceberArquivoSFTP fetches each listed name.
+                if (_pasta.Length > 1 && !_pasta.Substring(0, 1).Equals("/"))
+                    _pasta = "/" + _pasta;
                 Tamir.SharpSsh.jsch.JSch shell = new Tamir.SharpSsh.jsch.JSch();
-                Tamir.SharpSsh.jsch.Session session = shell.getSession(_usuarioFTP, _host, _portaFTP);
+                session = shell.getSession(_usuarioFTP, _host, _portaFTP);
                 Tamir.SharpSsh.jsch.UserInfo ui = new MyUserInfo
                 {
                     setPassword = _senhaFTP
@@ -1049,6 +1070,11 @@ namespace E066FTPNet
 
                 return false;
             }
+            finally
+            {
+                if (session != null)
+                    session.disconnect();
+            }
         }
 
         /// <summary>
@@ -1114,9 +1140,7 @@ namespace E066FTPNet
                 string _host;
                 int posicao = 0;
                 int tamanho = 0;
-                // This method requires a '/' in EnderecoFTP. Without one, Substring throws and the
-                // catch returns false.
-                _host = _enderecoFTP.Substring(0, _enderecoFTP.IndexOf("/"));
+                _host = _enderecoFTP.IndexOf("/") > 0 ? _enderecoFTP.Substring(0, _enderecoFTP.IndexOf("/")) : _enderecoFTP;
                 if (_host.IndexOf(":") > 0)
                 {
                     posicao = _host.IndexOf(":");
@@ -1137,7 +1161,7 @@ namespace E066FTPNet
                 posicao += 1; //não considerar o '/', caracteres usados na separação dos dados;
                 tamanho = 0;
                 tamanho = _enderecoFTP.Length;
-                string _pasta = _enderecoFTP.Substring(posicao, tamanho - posicao);
+                string _pasta = posicao > 0 ? _enderecoFTP.Substring(posicao, tamanho - posicao) : "";
 
                 UriBuilder uriBuilder = new UriBuilder();
                 uriBuilder.Host = _host;
@@ -1175,6 +1199,8 @@ namespace E066FTPNet
         /// </summary>
         public bool EnviarArquivoSFTP(ref string msgRet)
         {
+            Tamir.SharpSsh.jsch.Session session = null;
+            FileStream fs = null;
             try
             {
                 if (_portaFTP == 0)
@@ -1269,7 +1295,7 @@ namespace E066FTPNet
                 Tamir.SharpSsh.jsch.JSch shell = new Tamir.SharpSsh.jsch.JSch();
 
 
-                Tamir.SharpSsh.jsch.Session session = shell.getSession(_usuarioFTP, _host, _portaFTP);
+                session = shell.getSession(_usuarioFTP, _host, _portaFTP);
                 // The password goes through MyUserInfo. Its behaviour during connect is defined in
                 // MyUserInfo.
                 Tamir.SharpSsh.jsch.UserInfo ui = new MyUserInfo
@@ -1288,7 +1314,7 @@ namespace E066FTPNet
                 }
 
                 // This stream is only closed. put reads the file by its path.
-                FileStream fs = infoArquivo.OpenRead();
+                fs = infoArquivo.OpenRead();
 
                 Tamir.SharpSsh.jsch.Channel _channel = session.openChannel("sftp");
                 
@@ -1310,7 +1336,7 @@ namespace E066FTPNet
 
                 infoArquivo = null;
 
-                // Returns true after quit and exit. The session object is not disconnected here.
+                // Returns true after quit and exit; the session is disconnected below.
                 sftp.quit();
                 sftp.exit();
 
@@ -1325,6 +1351,13 @@ namespace E066FTPNet
                     msgRet = msgRet + " " + ex.Message;
                 return false;
             }
+            finally
+            {
+                if (fs != null)
+                    fs.Close();
+                if (session != null)
+                    session.disconnect();
+            }
         }
 
         /// <summary>
@@ -1333,6 +1366,7 @@ namespace E066FTPNet
         /// </summary>
         public bool ReceberArquivoSFTP(ref string msgRet)
         {
+            Tamir.SharpSsh.jsch.Session session = null;
             try
             {
                 if (_portaFTP == 0)
@@ -1423,7 +1457,7 @@ namespace E066FTPNet
                 Tamir.SharpSsh.jsch.JSch shell = new Tamir.SharpSsh.jsch.JSch();
 
 
-                Tamir.SharpSsh.jsch.Session session = shell.getSession(_usuarioFTP, _host, _portaFTP);
+                session = shell.getSession(_usuarioFTP, _host, _portaFTP);
                 Tamir.SharpSsh.jsch.UserInfo ui = new MyUserInfo
                 {
                     setPassword = _senhaFTP
@@ -1514,6 +1548,11 @@ namespace E066FTPNet
                     msgRet = msgRet + " " + ex.Message;
 
                 return false;
+            }
+            finally
+            {
+                if (session != null)
+                    session.disconnect();
             }
         }
     }

@@ -96,6 +96,7 @@ namespace ECRFTPNET
 				
 		public bool EnviarArquivo(ref string msgRet)
 		{
+			FileStream fs = null;
 			try
 			{
 				// The port is defaulted before any check and kept on the instance, so a later SFTP
@@ -209,7 +210,7 @@ namespace ECRFTPNET
 				byte[] buff = new Byte[buffLength];
 
 				//Abrir o arquivo para leitura
-				FileStream fs = objFile.OpenRead();
+				fs = objFile.OpenRead();
 
 				//Armazenar o objeto da conexão
 				Stream strm;
@@ -230,10 +231,10 @@ namespace ECRFTPNET
 
 				//Leitura do objeto de FileStream escrevendo nos dados de Stream do FTP.
 				int contentLen = fs.Read(buff, 0, buffLength);
-				// Returning here leaves fs and strm open.
 				if (!strm.CanWrite)
 				{
 					msgRet = "Não é possível escrever no endereço de FTP. Verifique as configurações.";
+					strm.Close();
 					return false;
 				}
 
@@ -259,11 +260,16 @@ namespace ECRFTPNET
 				if (_usuarioInternetID == 1) { msgRet += " " + ex.Message; }
 				return false;
 			}
+			finally
+			{
+				if (fs != null) { fs.Close(); }
+			}
 		}
 		
 		//Método para obter o arquivo do servidor de FTP, o ECR não tem acesso direto então tem que executar esse método.    
 		public bool ReceberArquivo(ref string msgRet)
 		{
+			FileStream outputStream = null;
 			try
 			{
 				if (_portaFTP == 0) { _portaFTP = 21; }
@@ -309,7 +315,7 @@ namespace ECRFTPNET
 				}
 
 				//Criar o arquivo no servidor local 
-				FileStream outputStream = new FileStream(_pastaLocal + "\\" + _arquivoDownload, FileMode.Create);
+				outputStream = new FileStream(_pastaLocal + "\\" + _arquivoDownload, FileMode.Create);
 
 				//Consistir o endereço do FTP
 				string servidorDeFTP;
@@ -389,6 +395,7 @@ namespace ECRFTPNET
 					// These messages use += so they keep any text left in msgRet by the earlier
 					// checks.
 					msgRet += "Não foi possível a conexão ao endereço de FTP. Verifique as configurações.";
+					response.Close();
 					return false;
 				}
 				//Total do arquivo
@@ -403,6 +410,7 @@ namespace ECRFTPNET
 				if (!ftpStream.CanRead)
 				{
 					msgRet += "Não foi possível a leitura no endereço de FTP. Verifique as configurações.";
+					response.Close();
 					return false;
 				}
 
@@ -437,6 +445,10 @@ namespace ECRFTPNET
 				msgRet = "Acesso ao download do arquivo não disponível.";
 				if (_usuarioInternetID == 1) { msgRet += " " + ex.Message; }
 				return false;
+			}
+			finally
+			{
+				if (outputStream != null) { outputStream.Close(); }
 			}
 		}
 		
@@ -477,7 +489,7 @@ namespace ECRFTPNET
 				}
 
 				//Consistir o FullAddress
-				string servidorDeFTP = _enderecoFTP.Substring(0, _enderecoFTP.IndexOf("/"));
+				string servidorDeFTP = _enderecoFTP.IndexOf("/") > 0 ? _enderecoFTP.Substring(0, _enderecoFTP.IndexOf("/")) : _enderecoFTP;
 				if (_enderecoFTP.Contains("ftp://"))
 				{
 					servidorDeFTP = _enderecoFTP.Substring(6, _enderecoFTP.LastIndexOf("/")-6);
@@ -504,7 +516,7 @@ namespace ECRFTPNET
 				posicaoInicial += 1;
 				posicaoFinal = 0;
 				posicaoFinal = _enderecoFTP.Length;
-				string pastaServidor = _enderecoFTP.Substring(posicaoInicial, posicaoFinal - posicaoInicial);
+				string pastaServidor = posicaoInicial > 0 ? _enderecoFTP.Substring(posicaoInicial, posicaoFinal - posicaoInicial) : "";
 
 				if (_enderecoFTP.Contains("ftp://"))
 				{
@@ -773,6 +785,7 @@ namespace ECRFTPNET
 		//Método para obter os arquivos do servidor de SFTP, o ECR não tem acesso direto então tem que executar esse método.    
 		public bool ReceberListadeArquivosSFTP(ref string msgRet)
 		{
+			Session session = null;
 			try
 			{
 				// The SFTP default is 22. The port override below compares against 22 instead of
@@ -802,7 +815,7 @@ namespace ECRFTPNET
 
 				//Consistir o endereço do FTP
 				string servidorDeFTP;
-				servidorDeFTP = _enderecoFTP.Substring(0, _enderecoFTP.IndexOf("/"));
+				servidorDeFTP = _enderecoFTP.IndexOf("/") > 0 ? _enderecoFTP.Substring(0, _enderecoFTP.IndexOf("/")) : _enderecoFTP;
 
 				int posicaoInicial = 0;
 				int posicaoFinal = 0;
@@ -826,10 +839,11 @@ namespace ECRFTPNET
 				posicaoFinal = 0;
 				posicaoFinal = _enderecoFTP.Length;
 
-				string pastaServidor = _enderecoFTP.Substring(posicaoInicial, posicaoFinal - posicaoInicial);
+				string pastaServidor = posicaoInicial > 0 ? _enderecoFTP.Substring(posicaoInicial, posicaoFinal - posicaoInicial) : "";
+				if (pastaServidor.Length > 1 && !pastaServidor.Substring(0, 1).Equals("/")) { pastaServidor = "/" + pastaServidor; }
 				//Conectar no SFTP											
 				JSch jSch = new JSch();
-				Session session = jSch.getSession(_usuarioFTP, servidorDeFTP, _portaFTP);
+				session = jSch.getSession(_usuarioFTP, servidorDeFTP, _portaFTP);
 				MyUserInfo ui = new MyUserInfo();
 				ui.setPassword = _senhaFTP;
 				UserInfo UserInfo = ui;
@@ -929,6 +943,10 @@ namespace ECRFTPNET
 				if (_usuarioInternetID == 1) { msgRet += " " + ex.Message; }
 				return false;
 			}
+			finally
+			{
+				if (session != null) { session.disconnect(); }
+			}
 		}
 		//Consiste os atributos.
 		private bool Consiste(ref string msgret)
@@ -975,7 +993,7 @@ namespace ECRFTPNET
 				if (_portaFTP == 0) { _portaFTP = 21; }
 
 				//Consistir o FullAddress
-				string servidorDeFTP = _enderecoFTP.Substring(0, _enderecoFTP.IndexOf("/"));
+				string servidorDeFTP = _enderecoFTP.IndexOf("/") > 0 ? _enderecoFTP.Substring(0, _enderecoFTP.IndexOf("/")) : _enderecoFTP;
 				if (_enderecoFTP.Contains("ftp://"))
 					servidorDeFTP = _enderecoFTP.Substring(6, _enderecoFTP.LastIndexOf("/") - 6);
 				int posicaoInicial = 0;
@@ -1000,7 +1018,7 @@ namespace ECRFTPNET
 				posicaoFinal = 0;
 				posicaoFinal = _enderecoFTP.Length;
 
-				string pastaServidor = _enderecoFTP.Substring(posicaoInicial, posicaoFinal - posicaoInicial);
+				string pastaServidor = posicaoInicial > 0 ? _enderecoFTP.Substring(posicaoInicial, posicaoFinal - posicaoInicial) : "";
 				if (_enderecoFTP.Contains("ftp://"))
 				{
 					pastaServidor = _enderecoFTP.Substring(_enderecoFTP.LastIndexOf("/")+1);
@@ -1034,6 +1052,8 @@ namespace ECRFTPNET
 		}
 		public bool EnviarArquivoSFTP(ref string msgRet)
 		{
+			Session session = null;
+			FileStream fs = null;
 			try
 			{
 				if (_portaFTP == 0) { _portaFTP = 22; }
@@ -1122,7 +1142,7 @@ namespace ECRFTPNET
 				    									
 				//Conectar no SFTP											
 				JSch jSch = new JSch();
-				Session session = jSch.getSession(_usuarioFTP, servidorDeFTP, _portaFTP);
+				session = jSch.getSession(_usuarioFTP, servidorDeFTP, _portaFTP);
 				MyUserInfo ui = new MyUserInfo();
 				ui.setPassword = _senhaFTP;
 				UserInfo UserInfo = ui;
@@ -1138,7 +1158,7 @@ namespace ECRFTPNET
 				}
 
 				//Abrir o arquivo para leitura
-				FileStream fs = objFile.OpenRead();
+				fs = objFile.OpenRead();
 				
 				//Enviar o arquivo para o SFTP													
 				Channel channel = session.openChannel("sftp");
@@ -1157,7 +1177,7 @@ namespace ECRFTPNET
 				//fechar os arquivos abertos.
 				fs.Close();
 				objFile = null;
-				// quit and exit close the channel only. The SSH session stays connected.
+				// quit and exit close the channel; the SSH session is disconnected below.
 				c.quit();
 				c.exit();
 				msgRet = "";
@@ -1169,10 +1189,16 @@ namespace ECRFTPNET
 				if (_usuarioInternetID == 1) { msgRet += " " + ex.Message; }
 				return false;
 			}
+			finally
+			{
+				if (fs != null) { fs.Close(); }
+				if (session != null) { session.disconnect(); }
+			}
 		}
 		//Método para obter o arquivo do servidor de FTP, o ECR não tem acesso direto então tem que executar esse método.    
 		public bool ReceberArquivoSFTP(ref string msgRet)
 		{
+			Session session = null;
 			try
 			{
 				if (_portaFTP == 0) { _portaFTP = 22; }
@@ -1262,7 +1288,7 @@ namespace ECRFTPNET
 				//buscar o arquivo no servidor
 				//Conectar no SFTP											
 				JSch jSch = new JSch();
-				Session session = jSch.getSession(_usuarioFTP, servidorDeFTP, _portaFTP);
+				session = jSch.getSession(_usuarioFTP, servidorDeFTP, _portaFTP);
 				MyUserInfo ui = new MyUserInfo();
 				ui.setPassword = _senhaFTP;
 				UserInfo UserInfo = ui;
@@ -1345,6 +1371,10 @@ namespace ECRFTPNET
 				if (_usuarioInternetID == 1) { msgRet += " " + ex.Message; }
 				return false;
 			}
+			finally
+			{
+				if (session != null) { session.disconnect(); }
+			}
 		}
 		public bool ConnectFTPS(ref string msgRet)
 		{
@@ -1371,6 +1401,13 @@ namespace ECRFTPNET
 
 				int posicaoInicial = 0;
 				int posicaoFinal = 0;
+
+				//Se tiver informado a porta na rota do FTP, ela vale quando a PortaFTP for 0 ou 21
+				if (servidorDeFTP.IndexOf(":") > 0)
+				{
+					if (portaFTP == 0 || portaFTP == 21) { portaFTP = Convert.ToInt32(servidorDeFTP.Substring(servidorDeFTP.IndexOf(":") + 1)); }
+					servidorDeFTP = servidorDeFTP.Substring(0, servidorDeFTP.IndexOf(":"));
+				}
 
 				posicaoInicial = _enderecoFTP.IndexOf("/");
 				posicaoInicial += 1;
@@ -1401,12 +1438,15 @@ namespace ECRFTPNET
 					conn.Port = portaFTP;
 
 					// Explicit mode opens a plain connection and upgrades it to TLS before login;
-					// a PortaFTP of 0 leaves the FtpClient default (21).
+					// a port of 0 (none in PortaFTP or in the address) leaves the FtpClient default (21).
 					conn.Connect();
 
 					// Listando os arquivos dentro da Pasta
 					foreach (FluentFTP.FtpListItem item in conn.GetListing(pastaServidor))
 					{
+						// Obtem o tempo de modificação
+						var modifTime = conn.GetModifiedTime(item.FullName);
+
 						// Caso seja um arquivo
 						if (item.Type == FluentFTP.FtpFileSystemObjectType.File)
 						{
@@ -1428,11 +1468,9 @@ namespace ECRFTPNET
 							// Download do arquivo para a maquina local
 						    conn.DownloadFile(pastaLocal + "\\" + item.Name, item.FullName);
 							
-							// Apaga o arquivo no FTP
-							conn.DeleteFile(item.FullName);
+							// Apaga o arquivo no FTP quando DeletaArquivoDownload for 'S'
+							if (_deletaArquivoDownload.Trim() == "S") { conn.DeleteFile(item.FullName); }
 						}
-						// Obtem o tempo de modificação
-						var modifTime = conn.GetModifiedTime(item.FullName);
 					}
 
 					conn.Disconnect();

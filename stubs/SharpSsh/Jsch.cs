@@ -66,6 +66,12 @@ namespace Tamir.SharpSsh.jsch
             client.Connect();
         }
 
+        public void disconnect()
+        {
+            if (client != null)
+                client.Disconnect();
+        }
+
         public Channel openChannel(string type)
         {
             if (type != "sftp")

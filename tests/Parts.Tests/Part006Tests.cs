@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using Xunit;
@@ -85,6 +86,45 @@ namespace Parts.Tests
             Assert.Equal(false, result["Return"]);
             Assert.Equal(string.Format(message, missing), result["msgRet"]);
         }
+
+        [Theory]
+        [InlineData("ReceberArquivo", false, "S")]
+        [InlineData("ReceberListadeArquivos", false, "N")]
+        [InlineData("ReceberListadeArquivosSFTP", true, "N")]
+        public void An_address_with_only_the_host_downloads_from_the_server_root(string method, bool sftp, string deleta)
+        {
+            string remote = Path.Combine(sftp ? "/srv/backoffice-sftp/root" : FtpRoot, Prefix + ".txt");
+            File.WriteAllText(remote, "raiz");
+            try
+            {
+                var result = Run(method, sftp ? "127.0.0.1:2222" : "127.0.0.1:2121", Local, "ArquivoDownload=" + Prefix + ".txt", "DeletaArquivoDownload=" + deleta);
+                Assert.Equal("", result["msgRet"]);
+                Assert.Equal("raiz", File.ReadAllText(Path.Combine(Local, Prefix + ".txt")));
+                Assert.Equal(deleta == "N", File.Exists(remote));
+            }
+            finally { File.Delete(remote); }
+        }
+
+        /// <summary>This process's connections to the SFTP server.</summary>
+        static int SftpConnections()
+        {
+            var ss = Process.Start(new ProcessStartInfo("ss", "-tnpH state established dst 127.0.0.1:2222") { RedirectStandardOutput = true, UseShellExecute = false });
+            string lines = ss.StandardOutput.ReadToEnd();
+            ss.WaitForExit();
+            return lines.Split('\n').Count(line => line.Contains("pid=" + Process.GetCurrentProcess().Id + ","));
+        }
+
+        [Theory]
+        [InlineData("EnviarArquivoSFTP", "127.0.0.1:2222/falta", "ArquivoUpload={0}.txt")]
+        [InlineData("ReceberArquivoSFTP", "127.0.0.1:2222/entrada", "ArquivoDownload={0}.txt")]
+        [InlineData("ReceberListadeArquivosSFTP", "127.0.0.1:2222/entrada", "ArquivoDownload={0}*")]
+        public void An_SFTP_call_leaves_no_connection_open(string method, string address, string member)
+        {
+            File.WriteAllText(Path.Combine(Local, Prefix + ".txt"), "x");
+            int before = SftpConnections();
+            Run(method, address, Local, string.Format(member, Prefix));
+            Assert.Equal(before, SftpConnections());
+        }
     }
 
     public class Part006Tests : FtpPartTests
@@ -93,5 +133,14 @@ namespace Parts.Tests
 
         [Fact]
         public void Upload_through_FluentFTP_puts_the_file_in_the_server_folder() => AssertUploads("EnviarArquivo", false, "VersaoApiFtp=2");
+
+        [Fact]
+        public void A_refused_download_leaves_the_local_file_closed()
+        {
+            File.WriteAllText(Path.Combine(ServerFolder(false), Prefix + ".txt"), "x");
+            var result = Run("ReceberArquivo", Address(false), Local, "ArquivoDownload=" + Prefix + ".txt", "SenhaFTP=errada");
+            Assert.Equal(false, result["Return"]);
+            File.WriteAllText(Path.Combine(Local, Prefix + ".txt"), "livre");
+        }
     }
 }
