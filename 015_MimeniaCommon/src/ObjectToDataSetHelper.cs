@@ -143,7 +143,6 @@ namespace Mimenia.Common
                 }
 
                 object[] rows;
-                int i;
                 // Rows are read starting from the first type in the list, so tipos[0] must be the
                 // type of the items in the collection.
                 Type tipo2 = (Type)tipos[0];
@@ -157,7 +156,6 @@ namespace Mimenia.Common
                         // Each row array is sized from the columns of every listed type, so nested
                         // objects found while filling must come from those same types.
                         rows = new object[totalPropriedades];
-                        i = 0;
                         PreencherLinhas(objetoBE, rows, propriedades2, tipos, dt, tipo2);
                         dt.Rows.Add(rows);
                         numLinha++;
