@@ -51,7 +51,7 @@ namespace E050INTEGRACLIENTE
             bool blCodigoConsulta = false;
             bool blDataConsulta = false;
 
-            string strretorno;
+            string situacao;
 
             string newsCodDescAtivPrinc;
             newsCodDescAtivPrinc = "";
@@ -79,7 +79,7 @@ namespace E050INTEGRACLIENTE
             // returns and the catch. A field the reply does not carry comes back as an empty
             // string.
             msgRet = "";
-            strretorno = "";
+            situacao = "";
 
             //Saídas
             nome = "";
@@ -207,8 +207,8 @@ namespace E050INTEGRACLIENTE
                             if (blSituacaoCadastro == true)
                             {
                                 blSituacaoCadastro = false;
-                                strretorno = xml_reader.ReadString();
-                                situacao_Cadastro_Srfb = strretorno;
+                                situacao = xml_reader.ReadString();
+                                situacao_Cadastro_Srfb = situacao;
                                 // Unless the caller passed "S", a refused status ends the call at
                                 // once with 10, leaving the outputs after it empty. Statuses are
                                 // compared upper-cased and echoed lower-cased, so "SUSPENSA" gives
@@ -218,18 +218,18 @@ namespace E050INTEGRACLIENTE
                                 {
                                     if (indicPJPF == "PJ")
                                     {
-                                        if (strretorno.ToUpper() == "BAIXADA" || strretorno.ToUpper() == "INAPTA" || strretorno.ToUpper() == "NULA" || strretorno.ToUpper() == "SUSPENSA")
+                                        if (situacao.ToUpper() == "BAIXADA" || situacao.ToUpper() == "INAPTA" || situacao.ToUpper() == "NULA" || situacao.ToUpper() == "SUSPENSA")
                                         {
-                                            msgRet = "A Situação cadastral do seu CNPJ está " + strretorno.ToLower() + ", não será possível carregar os dados. ";
+                                            msgRet = "A Situação cadastral do seu CNPJ está " + situacao.ToLower() + ", não será possível carregar os dados. ";
                                             codRetorno = 10;
                                             return codRetorno;
                                         }
                                     }
                                     else
                                     {       //PF
-                                        if (strretorno.ToUpper() == "CANCELADA" || strretorno.ToUpper() == "PENDENTE DE REGULARIZAÇÃO" || strretorno.ToUpper() == "SUSPENSA" || strretorno.ToUpper() == "NULA")
+                                        if (situacao.ToUpper() == "CANCELADA" || situacao.ToUpper() == "PENDENTE DE REGULARIZAÇÃO" || situacao.ToUpper() == "SUSPENSA" || situacao.ToUpper() == "NULA")
                                         {
-                                            msgRet = "A Situação cadastral do seu CPF está " + strretorno.ToLower() + ", não será possível carregar os dados. ";
+                                            msgRet = "A Situação cadastral do seu CPF está " + situacao.ToLower() + ", não será possível carregar os dados. ";
                                             codRetorno = 10;
                                             return codRetorno;
                                         }
@@ -385,8 +385,8 @@ namespace E050INTEGRACLIENTE
             bool blCodigoConsulta = false;
             bool blDataConsulta = false;
 
-            string strretorno;
-            strretorno = "";
+            string situacao;
+            situacao = "";
 
 
             xml = "<?xml version='1.0' encoding='utf-8'?>";
@@ -413,7 +413,7 @@ namespace E050INTEGRACLIENTE
             // As in ConsultaWSCliente, every out parameter is set before the try, so a field
             // missing from the reply comes back as an empty string.
             msgRet = "";
-            strretorno = "";
+            situacao = "";
 
             //Saídas
             razaoSocial = "";
@@ -534,8 +534,8 @@ namespace E050INTEGRACLIENTE
                             if (blSituacaoCadastro == true)
                             {
                                 blSituacaoCadastro = false;
-                                strretorno = xml_reader.ReadString();
-                                situacao_Cadastro_Sintegra = strretorno;
+                                situacao = xml_reader.ReadString();
+                                situacao_Cadastro_Sintegra = situacao;
                                 // Both branches below accept the same statuses: text starting with
                                 // "ATIV" in any case, or text of at least 9 characters starting
                                 // with "HABILITAD". "Ativo" and "Habilitado" pass, while "Baixado"
@@ -545,16 +545,16 @@ namespace E050INTEGRACLIENTE
                                 {
                                     if (indicPJPF == "PJ")
                                     {
-                                        if (strretorno.Length < 9)
+                                        if (situacao.Length < 9)
 	                                    {
-                                            if (!strretorno.ToUpper().StartsWith("ATIV"))
+                                            if (!situacao.ToUpper().StartsWith("ATIV"))
                                             {
                                                 msgRet = "A Situação cadastral do seu CNPJ não está ativa, não será possível carregar os dados. ";
                                                 codRetorno = 10;
                                                 return codRetorno;
                                             }
 	                                    }
-                                        else if (strretorno.Substring(0,4).ToUpper() != "ATIV" && strretorno.Substring(0,9).ToUpper() != "HABILITAD")
+                                        else if (situacao.Substring(0,4).ToUpper() != "ATIV" && situacao.Substring(0,9).ToUpper() != "HABILITAD")
                                         {
                                             msgRet = "A Situação cadastral do seu CNPJ não está ativa, não será possível carregar os dados. ";
                                             codRetorno = 10;
@@ -563,16 +563,16 @@ namespace E050INTEGRACLIENTE
                                     }
                                     else
                                     {
-                                        if (strretorno.Length >= 9)
+                                        if (situacao.Length >= 9)
                                         {
-                                            if (strretorno.Substring(0,4).ToUpper() != "ATIV" && strretorno.Substring(0,9).ToUpper() != "HABILITAD")
+                                            if (situacao.Substring(0,4).ToUpper() != "ATIV" && situacao.Substring(0,9).ToUpper() != "HABILITAD")
                                             {
                                                 msgRet = "A Situação cadastral do seu CPF não está ativa, não será possível carregar os dados. ";
                                                 codRetorno = 10;
                                                 return codRetorno;
                                             }
                                         }
-                                        else if (!strretorno.ToUpper().StartsWith("ATIV"))
+                                        else if (!situacao.ToUpper().StartsWith("ATIV"))
                                         {
                                             msgRet = "A Situação cadastral do seu CPF não está ativa, não será possível carregar os dados. ";
                                             codRetorno = 10;
