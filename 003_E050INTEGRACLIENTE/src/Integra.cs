@@ -53,8 +53,8 @@ namespace E050INTEGRACLIENTE
 
             string situacao;
 
-            string newsCodDescAtivPrinc;
-            newsCodDescAtivPrinc = "";
+            string novoCodDescAtivPrinc;
+            novoCodDescAtivPrinc = "";
 
             xml = "<?xml version='1.0' encoding='utf-8'?>";
             xml = xml + "<ConsultaRetorno  xmlns='http://ws.logisticadainformacao.srv.br/consultacadastro/consultacadastro.asmx'>";
@@ -259,10 +259,10 @@ namespace E050INTEGRACLIENTE
                                     else
                                     {
                                         codDescAtivPrinc = codDescAtivPrinc.Substring(0, 10);
-                                        newsCodDescAtivPrinc = codDescAtivPrinc.Substring(0, 2);
-                                        newsCodDescAtivPrinc = newsCodDescAtivPrinc + codDescAtivPrinc.Substring(3, 4) + "/";
-                                        newsCodDescAtivPrinc = newsCodDescAtivPrinc + codDescAtivPrinc.Substring(8, 2);
-                                        codDescAtivPrinc = newsCodDescAtivPrinc;
+                                        novoCodDescAtivPrinc = codDescAtivPrinc.Substring(0, 2);
+                                        novoCodDescAtivPrinc = novoCodDescAtivPrinc + codDescAtivPrinc.Substring(3, 4) + "/";
+                                        novoCodDescAtivPrinc = novoCodDescAtivPrinc + codDescAtivPrinc.Substring(8, 2);
+                                        codDescAtivPrinc = novoCodDescAtivPrinc;
                                     }
                                 }
                             }
