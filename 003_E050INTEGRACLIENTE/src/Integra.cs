@@ -347,7 +347,7 @@ namespace E050INTEGRACLIENTE
                 // as 10, with the exception text appended to the message. Outputs read before it
                 // keep their values.
                 codRetorno = 10;
-                msgRet = "Problemas na comunicação com a integração de Cliente. " + ex.Message.ToString();
+                msgRet = "Problemas na comunicação com a integração de Cliente. " + ex.Message;
                 return codRetorno;
             }
         }
@@ -680,7 +680,7 @@ namespace E050INTEGRACLIENTE
                 // Same rule as in ConsultaWSCliente: any exception gives 10, with its text
                 // appended, and outputs read so far are kept.
                 codRetorno = 10;
-                msgRet = "Problemas na comunicação com a integração de Cliente com Sintegra. " + ex.Message.ToString();
+                msgRet = "Problemas na comunicação com a integração de Cliente com Sintegra. " + ex.Message;
                 return codRetorno;
             }
         }
