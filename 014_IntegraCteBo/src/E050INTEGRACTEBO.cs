@@ -12,7 +12,7 @@ namespace IntegraCteBo
         /// </summary>
         public Int32 ConsultaWSCte(string cnpj, string tokenAccess, string chaveCte, out string msgRet, out string indicPJPFemit, out string cnpjEmit, out string ieEmit, out string ufEmit, out string retXml, out string chavesNFe, out string nomeEmit, out string fantasiaEmit, out string logradouroEmit, out string numeroEmit, out string complementoEmit, out string bairroEmit, out string codMunicipioEmit, out string MunicipioEmit, out string cepEmit, out string indicPJPFdest, out string cnpjDest, out string ieDest, out string nomeDest, out string fantasiaDest, out string logradouroDest, out string numeroDest, out string complementoDest, out string bairroDest, out string codMunicipioDest, out string municipioDest, out string cepDest, out string ufDest, out string codPaisDest, out string paisDest,out string indicPJPFremet,out string cnpjRemet, out string ieRemet, out string nomeRemet, out string fantasiaRemet, out string logradouroRemet, out string numeroRemet, out string complementoRemet, out string bairroRemet, out string codMunicipioRemet, out string municipioRemet, out string cepRemet, out string ufRemet, out string codPaisRemet, out string paisRemet,out string indicPJPFrecebedor,out string cnpjRecebedor, out string ieRecebedor, out string nomeRecebedor, out string fantasiaRecebedor, out string logradouroRecebedor, out string numeroRecebedor, out string complementoRecebedor, out string bairroRecebedor, out string codMunicipioRecebedor, out string municipioRecebedor, out string cepRecebedor, out string ufRecebedor, out string codPaisRecebedor, out string paisRecebedor)
         {
-            Int32 flagRet=10;
+            Int32 codRetorno=10;
             retXml = "";
             msgRet = "";
             indicPJPFemit="";
@@ -100,7 +100,7 @@ namespace IntegraCteBo
                         // ahead of it keep their values, and retXml keeps the raw reply.
                         case "STATUSDESCRICAO":
                             msgRet = "Erro na integração com a FR: " + xml.ReadString();
-                            return flagRet;
+                            return codRetorno;
 
                         case "INFNFE":
                             // The subtree reader keeps the inner loop inside this element. When it
@@ -245,17 +245,17 @@ namespace IntegraCteBo
 
                 // The reply counts as a success once it is read to the end without a status
                 // description, even if no party element was found.
-                flagRet = 0;
-                return flagRet;
+                codRetorno = 0;
+                return codRetorno;
             }
             catch (Exception r)
             {
                 // Call, SOAP and XML failures all end here with the same code. retXml is "" if the
                 // call failed, or the raw reply if parsing failed. Fields read before the failure
                 // keep their values.
-                flagRet = 10;
+                codRetorno = 10;
                 msgRet = "Problemas na comunicação de integração com o CTE: " + r.Message;
-                return flagRet;
+                return codRetorno;
             }
 
         }
