@@ -84,29 +84,29 @@ namespace IntegraCteBo
                 // The raw reply is stored before parsing starts, so the caller still gets it when
                 // parsing throws.
                 retXml = cte.CallConsultaCTe(cnpj, tokenAccess, chaveCte);
-                XmlTextReader xml = new XmlTextReader(new StringReader(retXml));
+                XmlTextReader reader = new XmlTextReader(new StringReader(retXml));
                 // A reply with a DOCTYPE throws here and goes to the catch below. With no
                 // resolver, no outside resource is fetched while reading.
-                xml.DtdProcessing = DtdProcessing.Prohibit;
-                xml.XmlResolver = null;
-                while (xml.Read())
+                reader.DtdProcessing = DtdProcessing.Prohibit;
+                reader.XmlResolver = null;
+                while (reader.Read())
                 {
                     // Names are compared in upper case, so tag case does not matter. Name includes
                     // any namespace prefix, so a prefixed tag matches no case.
-                    switch (xml.Name.ToUpper())
+                    switch (reader.Name.ToUpper())
                     {
                         // A status description in the reply means the service reported an error.
                         // The method stops and returns 10 at once. Fields parsed from elements
                         // ahead of it keep their values, and retXml keeps the raw reply.
                         case "STATUSDESCRICAO":
-                            msgRet = "Erro na integração com a FR: " + xml.ReadString();
+                            msgRet = "Erro na integração com a FR: " + reader.ReadString();
                             return codRetorno;
 
                         case "INFNFE":
                             // The subtree reader keeps the inner loop inside this element. When it
                             // ends, the outer reader sits on this element's end tag and carries on
                             // after it.
-                            XmlReader dfe = xml.ReadSubtree();
+                            XmlReader dfe = reader.ReadSubtree();
                             while (dfe.Read())
                             {
                                 if (dfe.Name.ToUpper() == "CHAVE")
@@ -119,7 +119,7 @@ namespace IntegraCteBo
                             }
                             break;
                         case "EMIT":
-                            XmlReader emit = xml.ReadSubtree();
+                            XmlReader emit = reader.ReadSubtree();
                             while (emit.Read())
                             {
                                 // Both CNPJ and CPF go into the same field, and the PJ/PF flag
@@ -153,7 +153,7 @@ namespace IntegraCteBo
                         // Recipient, sender and receiver also carry country code and name. The
                         // issuer has no country fields.
                         case "DEST":
-                            XmlReader dest = xml.ReadSubtree();
+                            XmlReader dest = reader.ReadSubtree();
                             while (dest.Read())
                             {
                                 if (dest.Name.ToUpper() == "CNPJ")
@@ -182,7 +182,7 @@ namespace IntegraCteBo
                             }
                             break;
                         case "REM":
-                            XmlReader rem = xml.ReadSubtree();
+                            XmlReader rem = reader.ReadSubtree();
                             while (rem.Read())
                             {
                                 if (rem.Name.ToUpper() == "CNPJ")
@@ -211,7 +211,7 @@ namespace IntegraCteBo
                             }
                             break;
                         case "RECEB":
-                            XmlReader receb = xml.ReadSubtree();
+                            XmlReader receb = reader.ReadSubtree();
                             while (receb.Read())
                             {
                                 if (receb.Name.ToUpper() == "CNPJ")
