@@ -248,13 +248,13 @@ namespace IntegraCteBo
                 codRetorno = 0;
                 return codRetorno;
             }
-            catch (Exception r)
+            catch (Exception ex)
             {
                 // Call, SOAP and XML failures all end here with the same code. retXml is "" if the
                 // call failed, or the raw reply if parsing failed. Fields read before the failure
                 // keep their values.
                 codRetorno = 10;
-                msgRet = "Problemas na comunicação de integração com o CTE: " + r.Message;
+                msgRet = "Problemas na comunicação de integração com o CTE: " + ex.Message;
                 return codRetorno;
             }
 
