@@ -404,9 +404,9 @@ namespace E050INTEGRANFE
 
                 indIEDest = xDocument["NFe"]["infNFe"]["dest"]["indIEDest"] == null ? "" : xDocument["NFe"]["infNFe"]["dest"]["indIEDest"].InnerText;
 
-                string IEDest = xDocument["NFe"]["infNFe"]["dest"]["IE"] == null ? "" : xDocument["NFe"]["infNFe"]["dest"]["IE"].InnerText;
+                string ieDestXML = xDocument["NFe"]["infNFe"]["dest"]["IE"] == null ? "" : xDocument["NFe"]["infNFe"]["dest"]["IE"].InnerText;
 
-                if (indIEDest != "2" && IEDest == "")
+                if (indIEDest != "2" && ieDestXML == "")
                 {
                     ieDest = "ISENTO";
                 }
@@ -902,9 +902,9 @@ namespace E050INTEGRANFE
                 if (indIEDest == "2")
                     ieDest = "ISENTO";
 
-                string IEDest = xDocument["NFe"]["infNFe"]["dest"]["IE"] == null ? "" : xDocument["NFe"]["infNFe"]["dest"]["IE"].InnerText;
+                string ieDestXML = xDocument["NFe"]["infNFe"]["dest"]["IE"] == null ? "" : xDocument["NFe"]["infNFe"]["dest"]["IE"].InnerText;
 
-                if (indIEDest != "2" && IEDest == "")
+                if (indIEDest != "2" && ieDestXML == "")
                 {
                     ieDest = "ISENTO";
                 }

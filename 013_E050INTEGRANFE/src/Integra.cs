@@ -219,10 +219,10 @@ namespace E050INTEGRANFE
                 }
 
                 indIEDest = (rootXml["NFe"]["infNFe"]["dest"]["indIEDest"] == null) ? "" : rootXml["NFe"]["infNFe"]["dest"]["indIEDest"].InnerText;
-                string x_ieDest = (rootXml["NFe"]["infNFe"]["dest"]["IE"] == null) ? "" : rootXml["NFe"]["infNFe"]["dest"]["IE"].InnerText;
+                string ieDestXML = (rootXml["NFe"]["infNFe"]["dest"]["IE"] == null) ? "" : rootXml["NFe"]["infNFe"]["dest"]["IE"].InnerText;
                 // Otherwise, a dest with no IE element or an empty one is also reported as
                 // "ISENTO".
-                if (indIEDest != "2" && x_ieDest == "")
+                if (indIEDest != "2" && ieDestXML == "")
                     ieDest = "ISENTO";
 
                 return resultCall;
@@ -449,8 +449,8 @@ namespace E050INTEGRANFE
             if (indIEDest == "2")
                 ieDest = "ISENTO";
 
-            string x_ieDest = (rootXml["NFe"]["infNFe"]["dest"]["IE"] == null) ? "" : rootXml["NFe"]["infNFe"]["dest"]["IE"].InnerText;
-            if (indIEDest != "2" && x_ieDest == "")
+            string ieDestXML = (rootXml["NFe"]["infNFe"]["dest"]["IE"] == null) ? "" : rootXml["NFe"]["infNFe"]["dest"]["IE"].InnerText;
+            if (indIEDest != "2" && ieDestXML == "")
                 ieDest = "ISENTO";
 
             // infAdic and entrega are optional, and their outs stay empty when absent. Only CNPJ
