@@ -306,18 +306,18 @@ namespace E050INTEGRANFE
 
             if (!string.IsNullOrEmpty(xmlConsultaNFe))
             {
-                string subToken1 = "<NFe";
+                string nfeTag = "<NFe";
                 // When NFe is wrapped, i.e. found after position 0, the text is cut from the first
                 // "<NFe" through the first "</NFe>", dropping the wrapper and anything after. For
                 // example, "<nfeProc><NFe>…</NFe><protNFe/></nfeProc>" keeps "<NFe>…</NFe>". A
                 // reply that starts with "<NFe" is kept whole.
-                if (xmlConsultaNFe.IndexOf(subToken1) > 0)
+                if (xmlConsultaNFe.IndexOf(nfeTag) > 0)
                 {
-                    int indexStart = xmlConsultaNFe.IndexOf(subToken1);
+                    int indexStart = xmlConsultaNFe.IndexOf(nfeTag);
 
-                    subToken1 = "</NFe>";
-                    int indexEnd = xmlConsultaNFe.IndexOf(subToken1);
-                    xmlConsultaNFe = xmlConsultaNFe.Substring(indexStart, (indexEnd + subToken1.Length - indexStart));
+                    nfeTag = "</NFe>";
+                    int indexEnd = xmlConsultaNFe.IndexOf(nfeTag);
+                    xmlConsultaNFe = xmlConsultaNFe.Substring(indexStart, (indexEnd + nfeTag.Length - indexStart));
                 }
             }
 
