@@ -75,8 +75,8 @@ namespace E050INTEGRANFE
             string uCom = "";
             string pesoLAux = "";
             string pesoBAux = "";
-            decimal pesoLAuxX = 0;
-            decimal pesoBAuxX = 0;
+            decimal pesoLKg = 0;
+            decimal pesoBKg = 0;
 
             try
             {
@@ -196,8 +196,8 @@ namespace E050INTEGRANFE
                                         if (flagCalcPesoTonBrivara == "S")
                                         {
                                             pesoLAux = readerXML.ReadString(); // AddOn 20-10-2016 para múltiplos volumes
-                                            pesoLAuxX = Convert.ToDecimal(pesoLAux.Replace(".", ",")) * 1000;
-                                            pesoL = pesoL + pesoLAuxX;
+                                            pesoLKg = Convert.ToDecimal(pesoLAux.Replace(".", ",")) * 1000;
+                                            pesoL = pesoL + pesoLKg;
 
                                         }
                                         else
@@ -231,8 +231,8 @@ namespace E050INTEGRANFE
                                         if (flagCalcPesoTonBrivara == "S")
                                         {
                                             pesoBAux = readerXML.ReadString();
-                                            pesoBAuxX = Convert.ToDecimal(pesoBAux.Replace(".", ",")) * 1000;
-                                            pesoB = pesoB + pesoBAuxX;
+                                            pesoBKg = Convert.ToDecimal(pesoBAux.Replace(".", ",")) * 1000;
+                                            pesoB = pesoB + pesoBKg;
 
                                         }
                                         else
@@ -525,8 +525,8 @@ namespace E050INTEGRANFE
             cnpjEntrega = "";
             ufEntrega = "";
 
-            decimal pesoLAuxX = 0;
-            decimal pesoBAuxX = 0;
+            decimal pesoLKg = 0;
+            decimal pesoBKg = 0;
 
             WSIntegraNFe.ConsultaNFe consultaNFe = new WSIntegraNFe.ConsultaNFe();
 
@@ -682,8 +682,8 @@ namespace E050INTEGRANFE
                                         if (flagCalcPesoTonBrivara == "S")
                                         {
                                             pesoLAux = readerXML.ReadString(); // AddOn 20-10-2016 para múltiplos volumes
-                                            pesoLAuxX = Convert.ToDecimal(pesoLAux.Replace(".", ",")) * 1000;
-                                            pesoL = pesoL + pesoLAuxX;
+                                            pesoLKg = Convert.ToDecimal(pesoLAux.Replace(".", ",")) * 1000;
+                                            pesoL = pesoL + pesoLKg;
 
                                         }
                                         else
@@ -718,8 +718,8 @@ namespace E050INTEGRANFE
                                         if (flagCalcPesoTonBrivara == "S")
                                         {
                                             pesoBAux = readerXML.ReadString();
-                                            pesoBAuxX = Convert.ToDecimal(pesoBAux.Replace(".", ",")) * 1000;
-                                            pesoB = pesoB + pesoBAuxX;
+                                            pesoBKg = Convert.ToDecimal(pesoBAux.Replace(".", ",")) * 1000;
+                                            pesoB = pesoB + pesoBKg;
 
                                         } 
                                         else

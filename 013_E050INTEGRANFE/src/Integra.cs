@@ -123,14 +123,14 @@ namespace E050INTEGRANFE
                                 // throws, and the call returns 10.
                                 if ((xmlUnidMedida == "TO" || xmlUnidMedida == "TON") && flagCalcPesoTonBrivara == "S")
                                 {
-                                    string pesoL_ = textReader.ReadString();
-                                    decimal pesoLxTolerancia = Convert.ToDecimal(pesoL_.Replace(".", ",")) * 1000;
-                                    pesoL += pesoLxTolerancia;
+                                    string pesoLAux = textReader.ReadString();
+                                    decimal pesoLKg = Convert.ToDecimal(pesoLAux.Replace(".", ",")) * 1000;
+                                    pesoL += pesoLKg;
                                 }
                                 else
                                 {
-                                    string pesoL_ = textReader.ReadString();
-                                    pesoL += Convert.ToDecimal(pesoL_.Replace(".", ","));
+                                    string pesoLAux = textReader.ReadString();
+                                    pesoL += Convert.ToDecimal(pesoLAux.Replace(".", ","));
                                 }
                             }
                             break;
@@ -139,14 +139,14 @@ namespace E050INTEGRANFE
                             {
                                 if ((xmlUnidMedida == "TO" || xmlUnidMedida == "TON") && flagCalcPesoTonBrivara == "S")
                                 {
-                                    string pesoB_ = textReader.ReadString();
-                                    decimal pesoBxTolerancia = Convert.ToDecimal(pesoB_.Replace(".", ",")) * 1000;
-                                    pesoB += pesoBxTolerancia;
+                                    string pesoBAux = textReader.ReadString();
+                                    decimal pesoBKg = Convert.ToDecimal(pesoBAux.Replace(".", ",")) * 1000;
+                                    pesoB += pesoBKg;
                                 }
                                 else
                                 {
-                                    string pesoB_ = textReader.ReadString();
-                                    pesoB += Convert.ToDecimal(pesoB_.Replace(".", ","));
+                                    string pesoBAux = textReader.ReadString();
+                                    pesoB += Convert.ToDecimal(pesoBAux.Replace(".", ","));
                                 }
                             }
                             break;
@@ -359,14 +359,14 @@ namespace E050INTEGRANFE
                         {
                             if ((xmlUnidMedida == "TO" || xmlUnidMedida == "TON") && flagCalcPesoTonBrivara == "S")
                             {
-                                string pesoL_ = textReader.ReadString();
-                                decimal pesoLxTolerancia = Convert.ToDecimal(pesoL_.Replace(".", ",")) * 1000;
-                                pesoL += pesoLxTolerancia;
+                                string pesoLAux = textReader.ReadString();
+                                decimal pesoLKg = Convert.ToDecimal(pesoLAux.Replace(".", ",")) * 1000;
+                                pesoL += pesoLKg;
                             }
                             else
                             {
-                                string pesoL_ = textReader.ReadString();
-                                pesoL += Convert.ToDecimal(pesoL_.Replace(".", ","));
+                                string pesoLAux = textReader.ReadString();
+                                pesoL += Convert.ToDecimal(pesoLAux.Replace(".", ","));
                             }
                         }
                         break;
@@ -375,14 +375,14 @@ namespace E050INTEGRANFE
                         {
                             if ((xmlUnidMedida == "TO" || xmlUnidMedida == "TON") && flagCalcPesoTonBrivara == "S")
                             {
-                                string pesoB_ = textReader.ReadString();
-                                decimal pesoBxTolerancia = Convert.ToDecimal(pesoB_.Replace(".", ",")) * 1000;
-                                pesoB += pesoBxTolerancia;
+                                string pesoBAux = textReader.ReadString();
+                                decimal pesoBKg = Convert.ToDecimal(pesoBAux.Replace(".", ",")) * 1000;
+                                pesoB += pesoBKg;
                             }
                             else
                             {
-                                string pesoB_ = textReader.ReadString();
-                                pesoB += Convert.ToDecimal(pesoB_.Replace(".", ","));
+                                string pesoBAux = textReader.ReadString();
+                                pesoB += Convert.ToDecimal(pesoBAux.Replace(".", ","));
                             }
                         }
                         break;
