@@ -458,8 +458,8 @@ namespace E050INTEGRANFE
         {
             
             OdbcCommand cmd = new OdbcCommand("exec Sp_061_Insere_Novo_Ncm ?,?");
-            cmd.Parameters.AddWithValue("@codNcm", (object)codNcm ?? "");
-            cmd.Parameters.AddWithValue("@descNcm", (object)descNcm ?? "");
+            cmd.Parameters.AddWithValue("@codNcm", codNcm ?? "");
+            cmd.Parameters.AddWithValue("@descNcm", descNcm ?? "");
 
             using (OdbcConnection connection = new OdbcConnection(connectionString))
             {
