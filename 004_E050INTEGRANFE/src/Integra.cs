@@ -413,10 +413,10 @@ namespace E050INTEGRANFE
 
                 return retFunc;
             }
-            catch (Exception catcher)
+            catch (Exception exception)
             {
                 int retFunc = 10;
-                msgRet = "Problemas na comunicação com a integração de NFe. " + catcher.Message;
+                msgRet = "Problemas na comunicação com a integração de NFe. " + exception.Message;
                 return retFunc; // em caso de problemas no processamento do componente WS
             }
 
@@ -946,10 +946,10 @@ namespace E050INTEGRANFE
 
                 return retFunc;
             }
-            catch (Exception catcher)
+            catch (Exception exception)
             {
                 int retFunc = 10;
-                msgRet = "Serviço de consulta de nota fiscal da FR instável. " + catcher.Message;
+                msgRet = "Serviço de consulta de nota fiscal da FR instável. " + exception.Message;
                 return retFunc; // em caso de problemas no processamento do componente WS
             }
 
