@@ -24,8 +24,6 @@ namespace E061HTMLTOPDF
                 // Code 39 uses the asterisk as its start and stop character.
                 barcode.StartChar = '*';
                 barcode.EndChar = '*';
-                barcode.StartChar = '*';
-                barcode.EndChar = '*';
                 // Size and position are in points from the top-left corner: a 220 by 45 barcode
                 // whose drawing point is at 340, 90.
                 barcode.Size = new XSize(220, 45);

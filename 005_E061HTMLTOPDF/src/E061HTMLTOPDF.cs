@@ -75,7 +75,7 @@ namespace E061HTMLTOPDF
             {
                 // Every exception, including save failures on PathTarget, is reduced to its
                 // message here.
-                msgRet = e.Message.ToString();
+                msgRet = e.Message;
                 return 10;
             }
         }
