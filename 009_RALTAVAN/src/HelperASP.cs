@@ -97,20 +97,16 @@ namespace RALTAVAN
             }
             return JsonConvert.SerializeObject(result);
         }
-        /// <summary>
-        /// The stream names are reversed: outputStream holds the compressed input and inputStream
-        /// collects the decompressed bytes.
-        /// </summary>
         public byte[] GzipDecompress(byte[] data)
         {
-            using (var inputStream = new MemoryStream())
-            using (var outputStream = new MemoryStream(data))
+            using (var outputStream = new MemoryStream())
+            using (var inputStream = new MemoryStream(data))
             {
                 // The GZip stream is closed before ToArray so all decompressed data has been
                 // copied out.
-                using (var gZipStream = new GZipStream(outputStream, CompressionMode.Decompress))
-                    gZipStream.CopyTo(inputStream);
-                return inputStream.ToArray();
+                using (var gZipStream = new GZipStream(inputStream, CompressionMode.Decompress))
+                    gZipStream.CopyTo(outputStream);
+                return outputStream.ToArray();
             }
         }
 
