@@ -61,11 +61,11 @@ namespace NorviDex
 
                 return 0;
             }
-            catch (Exception i)
+            catch (Exception e)
             {
                 // Every exception, including the validation ones above, is reported as code 10
                 // rather than thrown across COM.
-                msgRet = i.Message.ToString();
+                msgRet = e.Message;
                 return 10;
             }
         }
