@@ -40,7 +40,7 @@ namespace OBLEVIO
                     throw new ExceptionSig("Parâmetros da pesquisa incompletos. Faça o logon novamente");
 
                 Dictionary<int, string> param = new HelperDAO(conectadb).Parametros(5657);
-                int? TipoSelec = 0;
+                int tipoSelec = 0;
                 StringBuilder clausulaSql = new StringBuilder();
 
                 clausulaSql.Clear();
@@ -67,7 +67,7 @@ namespace OBLEVIO
                 clausulaSql.AppendLine("From   " + nomeTabela);
                 if (!string.IsNullOrWhiteSpace(conteudoCampo))
                 {
-                    if (TipoSelec == 1)
+                    if (tipoSelec == 1)
                         clausulaSql.AppendLine("Where     " + nomeCampo + " = '" + conteudoCampo + "'");
                     else
                         clausulaSql.AppendLine("Where     " + nomeCampo + " Like '" + conteudoCampo + "%'");
@@ -332,7 +332,7 @@ namespace OBLEVIO
                 if (string.IsNullOrWhiteSpace(nomeTabela) || string.IsNullOrWhiteSpace(nomeCampo) || string.IsNullOrWhiteSpace(nomeCampoId))
                     throw new ExceptionSig("Parâmetros da pesquisa incompletos. Faça o logon novamente");
 
-                var tipoSelec_int = 0;
+                var contador = 0;
 
                 StringBuilder clausulaSql = new StringBuilder();
                 if (!string.IsNullOrWhiteSpace(conteudoCampo))
@@ -346,9 +346,9 @@ namespace OBLEVIO
                     if (!string.IsNullOrWhiteSpace(filtroSql))
                         clausulaSql.AppendLine((string.IsNullOrWhiteSpace(conteudoCampo) ? "Where" : "And") + " " + filtroSql);
 
-                    tipoSelec_int = new GenericDAO(conectadb, null).ExecuteScalar<int>(clausulaSql.ToString());
+                    contador = new GenericDAO(conectadb, null).ExecuteScalar<int>(clausulaSql.ToString());
 
-                    if (tipoSelec_int == 0)
+                    if (contador == 0)
                         throw new ExceptionSig("Pesquisa não encontrou nenhuma ocorrência que atenda ao critério informado");
                 }
 
@@ -369,7 +369,7 @@ namespace OBLEVIO
                 clausulaSql.AppendLine("From     " + nomeTabela);
                 if (!string.IsNullOrWhiteSpace(conteudoCampo))
                 {
-                    if (tipoSelec_int == 1 || tipoSelec == "=")
+                    if (contador == 1 || tipoSelec == "=")
                         clausulaSql.AppendLine("Where     " + nomeCampo + " = '" + conteudoCampo + "'");
                     else
                         clausulaSql.AppendLine("Where     " + nomeCampo + " Like '" + conteudoCampo + "%'");
@@ -383,13 +383,13 @@ namespace OBLEVIO
                 else
                     clausulaSql.AppendLine("Order By  " + nomeCampo);
 
-                var returnSql = new GenericDAO(conectadb, null).Query(clausulaSql.ToString()) as IEnumerable<IDictionary<string, object>>;
-                if (returnSql == null)
+                var returnQuery = new GenericDAO(conectadb, null).Query(clausulaSql.ToString()) as IEnumerable<IDictionary<string, object>>;
+                if (returnQuery == null)
                     throw new ExceptionSig("Pesquisa não encontrou nenhuma ocorrência.");
 
-                arrNomeCampo = returnSql.Select(l => l.Values.ToArray()[0]).ToArray();
-                arrNomeCampoId = returnSql.Select(l => l.Values.ToArray()[1]).ToArray();
-                var qtde = returnSql.Count();
+                arrNomeCampo = returnQuery.Select(l => l.Values.ToArray()[0]).ToArray();
+                arrNomeCampoId = returnQuery.Select(l => l.Values.ToArray()[1]).ToArray();
+                var qtde = returnQuery.Count();
                 qtdeOcorr = qtde.ToString();
                 return 0;
             }
