@@ -19,7 +19,6 @@ namespace OBLEVIO
         {
             msgRet = null;
             arrNomeCampo = null;
-            arrNomeCampo = null;
             arrNomeCampoId = null;
             qtdeOcorr = null;
 
@@ -88,8 +87,7 @@ namespace OBLEVIO
 
                 arrNomeCampo = returnQuery.Select(l => l.Values.ToArray()[0]).ToArray();
                 arrNomeCampoId = returnQuery.Select(l => l.Values.ToArray()[1]).ToArray();
-                var qtde = returnQuery.Count();
-                qtdeOcorr = qtde.ToString();
+                qtdeOcorr = returnQuery.Count().ToString();
 
                 return 0;
             }
@@ -107,7 +105,6 @@ namespace OBLEVIO
         public int gBusca_Geral2(string conectadb, string empresaId, string inUsuarioId, string bancoDados, string nomeProduto, string nomeTabela, string nomeCampo, string nomeCampoId, string filtroSql, string campoOrder, string conteudoCampo, out object arrNomeCampo, out object arrNomeCampoId, string qtdeOcorr, out string msgRet)
         {
             msgRet = null;
-            arrNomeCampo = null;
             arrNomeCampo = null;
             arrNomeCampoId = null;
 
@@ -169,8 +166,7 @@ namespace OBLEVIO
                 arrNomeCampo = returnQuery.Select(l => l.Values.ToArray()[0]).ToArray();
                 arrNomeCampoId = returnQuery.Select(l => l.Values.ToArray()[1]).ToArray();
 
-                var qtde = returnQuery.Count();
-                qtdeOcorr = qtde.ToString();
+                qtdeOcorr = returnQuery.Count().ToString();
 
                 return 0;
             }
@@ -310,7 +306,6 @@ namespace OBLEVIO
         {
             msgRet = null;
             arrNomeCampo = null;
-            arrNomeCampo = null;
             arrNomeCampoId = null;
 
             int usuarioId = inUsuarioId?.ToInt() ?? 0;
@@ -389,8 +384,7 @@ namespace OBLEVIO
 
                 arrNomeCampo = returnQuery.Select(l => l.Values.ToArray()[0]).ToArray();
                 arrNomeCampoId = returnQuery.Select(l => l.Values.ToArray()[1]).ToArray();
-                var qtde = returnQuery.Count();
-                qtdeOcorr = qtde.ToString();
+                qtdeOcorr = returnQuery.Count().ToString();
                 return 0;
             }
             catch (ExceptionSig ex)
