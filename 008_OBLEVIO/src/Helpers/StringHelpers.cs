@@ -13,11 +13,11 @@ namespace OBLEVIO.Helpers
             {
                 if (!string.IsNullOrWhiteSpace(campo))
                 {
-                    var temp = campo.Trim();
+                    var campoSql = campo.Trim();
                     if (bancoDados == "SQLSERVER")
-                        if (!temp.Contains("[") && !temp.Contains("."))
-                            temp = "[" + temp + "]";
-                    if (!res.Contains(temp)) res.Add(temp);
+                        if (!campoSql.Contains("[") && !campoSql.Contains("."))
+                            campoSql = "[" + campoSql + "]";
+                    if (!res.Contains(campoSql)) res.Add(campoSql);
                 }
             }
             return string.Join(",", res.ToArray());
