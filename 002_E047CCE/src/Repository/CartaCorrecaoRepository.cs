@@ -177,10 +177,10 @@ namespace E047CCE.Repository
             using (IDbConnection connection = base.GetConnection())
             {
                 var adjacentes = connection.Query<Adjacentes, dynamic, Adjacentes>("SP_047_CCE_LISTA_ELE_ADJCT"
-                    , (obj, retorno) =>
+                    , (adjacente, retorno) =>
                     {
-                        obj.Descricao = retorno.Descrição;
-                        return obj;
+                        adjacente.Descricao = retorno.Descrição;
+                        return adjacente;
                     }
                     , new
                     {

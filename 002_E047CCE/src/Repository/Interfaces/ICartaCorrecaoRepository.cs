@@ -11,7 +11,7 @@ namespace E047CCE.Repository.Interfaces
 
         XmlDocument ConsultaXmlAutorizacao(int CTeId);
 
-        TextoXmlAut ConsultaXPath(int LeitauteId);
+        TextoXmlAut ConsultaXPath(int LeiauteId);
         /// <summary>
         /// Fills Conteudo, and the Elementos entries for groups, on the TextoXmlAut passed in.
         /// </summary>
