@@ -58,9 +58,7 @@ namespace E047CCE
             cartaCorrecaoUI = new CartaCorrecaoCTeUI();
             Globals.SetVariables(inStrConectaDBNet, inStrBancoDados, inIntUsuarioInternetId);
 
-            Documento documento = cartaCorrecaoUI.ConsultaCTe(inIntCTe_Id, ref outMsgRet);
-
-            return documento;
+            return cartaCorrecaoUI.ConsultaCTe(inIntCTe_Id, ref outMsgRet);
         }
 
         public string ConsultaXmlAutorizacao(string inStrConectaDBNet, string inStrBancoDados, int inIntUsuarioInternetId, int inIntCTe_Id, ref string outMsgRet)
@@ -69,11 +67,9 @@ namespace E047CCE
             cartaCorrecaoUI = new CartaCorrecaoCTeUI();
             Globals.SetVariables(inStrConectaDBNet, inStrBancoDados, inIntUsuarioInternetId);
 
-            XmlDocument xmlAutorizaCtObj = cartaCorrecaoUI.ConsultaXmlAutorizacao(inIntCTe_Id, ref outMsgRet);
-
             // If the lookup returns null, this line throws a NullReferenceException instead of
             // returning an empty string.
-            return xmlAutorizaCtObj.InnerXml;
+            return cartaCorrecaoUI.ConsultaXmlAutorizacao(inIntCTe_Id, ref outMsgRet).InnerXml;
         }
 
         public object ConsultaTextoXmlAutorizacao(string inStrConectaDBNet, string inStrBancoDados, int inIntUsuarioInternetId, int inCTeId, int inLeiauteId, int inIndice, ref string outMsgRet)
@@ -82,9 +78,7 @@ namespace E047CCE
             cartaCorrecaoUI = new CartaCorrecaoCTeUI();
             Globals.SetVariables(inStrConectaDBNet, inStrBancoDados, inIntUsuarioInternetId);
 
-            object dadosXmlAutorizaCte = cartaCorrecaoUI.ConsultaTextoXmlAutorizacao(inCTeId, inLeiauteId, inIndice, ref outMsgRet);
-
-            return dadosXmlAutorizaCte;
+            return cartaCorrecaoUI.ConsultaTextoXmlAutorizacao(inCTeId, inLeiauteId, inIndice, ref outMsgRet);
         }
 
         public object ConsultaDadosLeiaute(string inStrConectaDBNet, string inStrBancoDados, int inIntUsuarioInternetId, string inInfModal, ref string outMsgRet)
@@ -95,9 +89,7 @@ namespace E047CCE
 
             // The result is copied into a plain object array so COM clients receive a SAFEARRAY of
             // VARIANT rather than a generic .NET enumerable.
-            IEnumerable<object> dadosLeiaute = cartaCorrecaoUI.ConsultaDadosLeiaute(inInfModal, ref outMsgRet).Cast<object>();
-
-            return dadosLeiaute.ToArray();
+            return cartaCorrecaoUI.ConsultaDadosLeiaute(inInfModal, ref outMsgRet).Cast<object>().ToArray();
         }
 
         /// <summary>
@@ -123,9 +115,7 @@ namespace E047CCE
             cartaCorrecaoUI = new CartaCorrecaoCTeUI();
             Globals.SetVariables(inStrConectaDBNet, inStrBancoDados, inIntUsuarioInternetId);
 
-            string inicio = cartaCorrecaoUI.AlteraNovoValor(inIntCTe_Id, campoAlterado, EndPessoaId, ContainerId, LacreId, ref outMsgRet);
-
-            return inicio;
+            return cartaCorrecaoUI.AlteraNovoValor(inIntCTe_Id, campoAlterado, EndPessoaId, ContainerId, LacreId, ref outMsgRet);
         }
 
         #region Dispose

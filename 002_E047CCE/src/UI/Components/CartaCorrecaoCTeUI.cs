@@ -35,8 +35,7 @@ namespace E047CCE.UI.Components
             CartaCorrecaoCTeBO CCeCTeBO = new CartaCorrecaoCTeBO();
             // The layout array is returned as received. CCE casts and copies it again before it
             // goes to COM.
-            object[] dadosLeiaute = CCeCTeBO.ConsultaDadosLeiaute(infModal, ref mensagem);
-            return dadosLeiaute;
+            return CCeCTeBO.ConsultaDadosLeiaute(infModal, ref mensagem);
         }
 
         public object ConvertToJSON(string jsonString, ref string outMsgRet)
