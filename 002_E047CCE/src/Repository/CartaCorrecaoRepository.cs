@@ -254,9 +254,8 @@ namespace E047CCE.Repository
                     , splitOn: "Id,Ocorrencia"
                     , commandType: CommandType.StoredProcedure);
 
-                // Equivalent to !retorno.Any(). An empty result is returned as null instead of an
-                // empty array.
-                if (retorno.Any() == false == true)
+                // An empty result is returned as null instead of an empty array.
+                if (!retorno.Any())
                     return null;
                 else
                     return retorno.ToArray();
