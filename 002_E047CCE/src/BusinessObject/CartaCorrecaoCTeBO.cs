@@ -65,7 +65,7 @@ namespace E047CCE.BusinessObject
         public Object ConTextoXmlAutorizacao(int cteId, int leiauteId, int indice, ref string mensagem)
         {
             TextoXmlAut textoXmlAutorizacao = new TextoXmlAut();
-            RetTextoXmlAut RetTextoXmlAut = new RetTextoXmlAut();
+            RetTextoXmlAut retTextoXmlAut = new RetTextoXmlAut();
             try
             {
                 textoXmlAutorizacao = _cartaCorrecaoRepository.ConsultaXPath(leiauteId);
@@ -78,7 +78,7 @@ namespace E047CCE.BusinessObject
             catch (Exception ex)
             {
                 mensagem = Message.MensagemErro("Não foi possível consultar os dados do leiaute.", ex);
-                return RetTextoXmlAut;
+                return retTextoXmlAut;
             }
 
             try
@@ -88,7 +88,7 @@ namespace E047CCE.BusinessObject
             catch (Exception ex)
             {
                 mensagem = Message.MensagemErro("Não foi possível consultar os dados do xml de autorização.", ex);
-                return RetTextoXmlAut;
+                return retTextoXmlAut;
             }
 
             try
@@ -96,8 +96,8 @@ namespace E047CCE.BusinessObject
                 // The XPath needs at least two segments: "a/b/c" gives group "b" and field "c". A
                 // single segment throws and leaves the title and content unset.
                 string[] lsTag                          = textoXmlAutorizacao.xPath.Split('/');
-                RetTextoXmlAut.TagGrupo                 = lsTag[lsTag.Length - 2];
-                RetTextoXmlAut.TagCampo                 = lsTag[lsTag.Length - 1];
+                retTextoXmlAut.TagGrupo                 = lsTag[lsTag.Length - 2];
+                retTextoXmlAut.TagCampo                 = lsTag[lsTag.Length - 1];
                 if (textoXmlAutorizacao.Ele.Contains("G"))
                 {
                     StringBuilder builder               = new StringBuilder();
@@ -110,12 +110,12 @@ namespace E047CCE.BusinessObject
                             builder.AppendLine(item.Descricao + ": " + item.Conteudo);
                         } 
                     }
-                    RetTextoXmlAut.Titulo           = textoXmlAutorizacao.Descricao;
-                    RetTextoXmlAut.Conteudo         = builder.ToString();
+                    retTextoXmlAut.Titulo           = textoXmlAutorizacao.Descricao;
+                    retTextoXmlAut.Conteudo         = builder.ToString();
                 } else
                 {
-                    RetTextoXmlAut.Titulo           = textoXmlAutorizacao.Descricao;
-                    RetTextoXmlAut.Conteudo         = textoXmlAutorizacao.Conteudo;
+                    retTextoXmlAut.Titulo           = textoXmlAutorizacao.Descricao;
+                    retTextoXmlAut.Conteudo         = textoXmlAutorizacao.Conteudo;
                 }
 
             }
@@ -124,7 +124,7 @@ namespace E047CCE.BusinessObject
                 mensagem = Message.MensagemErro("Não foi possível consultar os dados do xml de autorização.", ex);
             }
 
-            return RetTextoXmlAut;
+            return retTextoXmlAut;
         }
 
         public CampoLeiaute[] ConsultaDadosLeiaute(string infModal, ref string mensagem)
