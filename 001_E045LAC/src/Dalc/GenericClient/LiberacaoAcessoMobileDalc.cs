@@ -43,28 +43,28 @@ namespace E045LAC.Dalc.GenericClient
                 // IndexOutOfRangeException for a missing name, even when its value would be null.
                 while (reader.Read())
                 {
-                    Liberacao Liberacao = new Liberacao();
+                    Liberacao liberacao = new Liberacao();
 
                     if (!reader.IsDBNull(reader.GetOrdinal("Acesso_Lib_Id")))
                     {
-                        Liberacao.Id = DBHelper.ToInt32(reader["Acesso_Lib_Id"]);
+                        liberacao.Id = DBHelper.ToInt32(reader["Acesso_Lib_Id"]);
                     }
 
                     if (!reader.IsDBNull(reader.GetOrdinal("Tab_Status_Id")))
                     {
-                        Liberacao.Status = DBHelper.ToInt32(reader["Tab_Status_Id"]);
+                        liberacao.Status = DBHelper.ToInt32(reader["Tab_Status_Id"]);
                     }
 
                     if (!reader.IsDBNull(reader.GetOrdinal("IMEI")))
                     {
-                        Liberacao.IMEI = DBHelper.ToString(reader["IMEI"]);
+                        liberacao.IMEI = DBHelper.ToString(reader["IMEI"]);
                     }
 
                     // A null column replaces nothing, so the empty Dispositivo from the Liberacao
                     // constructor stays in place and callers never get a null reference.
                     if (!reader.IsDBNull(reader.GetOrdinal("Modelo")))
                     {
-                        Liberacao.Dispositivo = new Dispositivo
+                        liberacao.Dispositivo = new Dispositivo
                         {
                             Modelo = DBHelper.ToString(reader["Modelo"])
                         };
@@ -72,7 +72,7 @@ namespace E045LAC.Dalc.GenericClient
 
                     if (!reader.IsDBNull(reader.GetOrdinal("Usu_Nome")))
                     {
-                        Liberacao.Usuario = new Usuario
+                        liberacao.Usuario = new Usuario
                         {
                             Nome = DBHelper.ToString(reader["Usu_Nome"]),
                         };
@@ -80,7 +80,7 @@ namespace E045LAC.Dalc.GenericClient
 
                     if (!reader.IsDBNull(reader.GetOrdinal("Mot_Nome_Fantasia")))
                     {
-                        Liberacao.Motorista = new Pessoa
+                        liberacao.Motorista = new Pessoa
                         {
                             NomeFantasia = DBHelper.ToString(reader["Mot_Nome_Fantasia"])
                         };
@@ -88,7 +88,7 @@ namespace E045LAC.Dalc.GenericClient
 
                     if (!reader.IsDBNull(reader.GetOrdinal("For_Nome_Fantasia")))
                     {
-                        Liberacao.Fornecedor = new Pessoa()
+                        liberacao.Fornecedor = new Pessoa()
                         {
                             NomeFantasia = DBHelper.ToString(reader["For_Nome_Fantasia"])
                         };
@@ -96,10 +96,10 @@ namespace E045LAC.Dalc.GenericClient
 
                     if (!reader.IsDBNull(reader.GetOrdinal("EMP_NOME_FANTASIA")))
                     {
-                        Liberacao.EmpNomeEmpresa = DBHelper.ToString(reader["EMP_NOME_FANTASIA"]);
+                        liberacao.EmpNomeEmpresa = DBHelper.ToString(reader["EMP_NOME_FANTASIA"]);
                     }
 
-                    listaLib.Add(Liberacao);
+                    listaLib.Add(liberacao);
                 }
             }
             return listaLib;
