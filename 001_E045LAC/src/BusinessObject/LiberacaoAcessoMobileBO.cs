@@ -136,16 +136,16 @@ namespace E045LAC.BusinessObject
                 mensagemEspecifica = mensagem;
 
 
-            LogMsgHelper args = new LogMsgHelper
+            LogMsgHelper logMsg = new LogMsgHelper
             {
                 DatabaseSettings = _databaseSettings,
                 TipoMsg = TipoMsg.Erro
             };
             // The logged text is held to 255 characters, so a long stack trace may be cut off in
             // the log.
-            args.ValorizarMensagem(mensagem, 255);
-            args.UsuarioId = usuarioId;
-            args.GravarLogMsg();
+            logMsg.ValorizarMensagem(mensagem, 255);
+            logMsg.UsuarioId = usuarioId;
+            logMsg.GravarLogMsg();
 
             return mensagemEspecifica;
         }
