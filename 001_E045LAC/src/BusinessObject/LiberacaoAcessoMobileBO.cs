@@ -124,7 +124,7 @@ namespace E045LAC.BusinessObject
             catch(Exception)
             {}
 
-            string nomeMetodo = "Método: " + sf.GetMethod().Name.ToString() + ". ";
+            string nomeMetodo = "Método: " + sf.GetMethod().Name + ". ";
             mensagem = mensagem + " " + ex.Message + " " + linha + coluna + nomeMetodo + nomeArquivo;
 
 
