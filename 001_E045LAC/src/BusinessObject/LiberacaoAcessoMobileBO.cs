@@ -32,7 +32,6 @@ namespace E045LAC.BusinessObject
 
         public List<Liberacao> ConsultaLista(Int32 UsuarioId, ref String Mensagem)
         {
-            Liberacao tipo = new Liberacao();
             try
             {
                 return libAcessoCompose.ConsultaListaLiberacao(_databaseSettings);
@@ -63,7 +62,6 @@ namespace E045LAC.BusinessObject
         }
         public Boolean AlteraStatus(int usuarioId, int acessoLibId, Int32 statusId, ref String msgRet)
         {
-            Liberacao cadastro = new Liberacao();
             try
             {
                 return libAcessoCompose.AlteracaoStatus(_databaseSettings, usuarioId, acessoLibId, statusId);
