@@ -15,8 +15,8 @@ namespace E045LAC.Dalc
                 // If this string no longer matches the class's namespace and name, CreateInstance
                 // returns null. The failure then only shows up later, as a NullReferenceException
                 // on first use.
-                String namespaceApp = "E045LAC.Dalc.GenericClient.LiberacaoAcessoMobileCompose";
-                return (ILiberacaoAcessoMobileCompose)Assembly.GetExecutingAssembly().CreateInstance(namespaceApp);
+                String typeName = "E045LAC.Dalc.GenericClient.LiberacaoAcessoMobileCompose";
+                return (ILiberacaoAcessoMobileCompose)Assembly.GetExecutingAssembly().CreateInstance(typeName);
             }
         }
     }
