@@ -44,7 +44,7 @@ namespace Mimenia.Common
 
                 // A maximum of 0 or less switches the maximum check off, so a limit of 0 means "no
                 // limit" rather than "must be empty".
-                if (DBHelper.ToInt32(qtdeCaracteresMax) > 0 && buffer.Length > DBHelper.ToInt32(qtdeCaracteresMax))
+                if (qtdeCaracteresMax > 0 && buffer.Length > qtdeCaracteresMax)
                 {
                     msgRet = "Preencha " + tituloCampo + " com, no máximo, " + qtdeCaracteresMax + " caracteres.";
                     return false;
@@ -52,7 +52,7 @@ namespace Mimenia.Common
 
                 // The length is measured on the untrimmed text, so surrounding spaces count toward
                 // both limits.
-                if (DBHelper.ToInt32(qtdeCaracteresMin) > 0 && buffer.Length < DBHelper.ToInt32(qtdeCaracteresMin))
+                if (qtdeCaracteresMin > 0 && buffer.Length < qtdeCaracteresMin)
                 {
                     msgRet = "Preencha " + tituloCampo + " com, no mínimo, " + qtdeCaracteresMin + " caracteres.";
                     return false;
@@ -123,13 +123,13 @@ namespace Mimenia.Common
 
                 // A limit of 0 disables that bound, so a range that should start or end exactly at
                 // zero cannot be enforced. For example, a minimum of 0 also lets -5 through.
-                if (DBHelper.ToInt64(limiteMinimo) != 0 && DBHelper.ToInt64(buffer) < DBHelper.ToInt64(limiteMinimo))
+                if (limiteMinimo != 0 && DBHelper.ToInt64(buffer) < limiteMinimo)
                 {
                     msgRet = tituloCampo + " deve ser igual ou maior que " + limiteMinimo;
                     return false;
                 }
 
-                if (DBHelper.ToInt64(limiteMaximo) != 0 && DBHelper.ToInt64(buffer) > DBHelper.ToInt64(limiteMaximo))
+                if (limiteMaximo != 0 && DBHelper.ToInt64(buffer) > limiteMaximo)
                 {
                     msgRet = tituloCampo + " deve ser igual ou menor que " + limiteMaximo;
                     return false;
@@ -187,13 +187,13 @@ namespace Mimenia.Common
                 }
 
                 // As with whole numbers, a bound of exactly 0 is treated as "no bound".
-                if (DBHelper.ToDouble(limiteMinimo) != 0 && DBHelper.ToDouble(buffer) < DBHelper.ToDouble(limiteMinimo))
+                if (limiteMinimo != 0 && DBHelper.ToDouble(buffer) < limiteMinimo)
                 {
                     msgRet = tituloCampo + " deve ser igual ou maior que " + limiteMinimo;
                     return false;
                 }
 
-                if (DBHelper.ToDouble(limiteMaximo) != 0 && DBHelper.ToDouble(buffer) > DBHelper.ToDouble(limiteMaximo))
+                if (limiteMaximo != 0 && DBHelper.ToDouble(buffer) > limiteMaximo)
                 {
                     msgRet = tituloCampo + " deve ser igual ou menor que " + limiteMaximo;
                     return false;
@@ -400,7 +400,7 @@ namespace Mimenia.Common
                     }
 
                     // A limit of 0 or below turns off the span check.
-                    if (DBHelper.ToInt64(diferencaDeAte) != 0 && diferencaDeAte > 0)
+                    if (diferencaDeAte != 0 && diferencaDeAte > 0)
                     {
                         int diferenca;
                         // The span is counted in whole days from start to end. For example,
@@ -582,31 +582,22 @@ namespace Mimenia.Common
                 switch (conteudo.Substring(i, 1))
                 {
                     case "'":
-                        buffer = buffer;
                         break;
                     case "<":
-                        buffer = buffer;
                         break;
                     case ">":
-                        buffer = buffer;
                         break;
                     case "(":
-                        buffer = buffer;
                         break;
                     case ")":
-                        buffer = buffer;
                         break;
                     case ";":
-                        buffer = buffer;
                         break;
                     case "%":
-                        buffer = buffer;
                         break;
                     case "&":
-                        buffer = buffer;
                         break;
                     case "+":
-                        buffer = buffer;
                         break;
                     default:
                         buffer = buffer + conteudo.Substring(i, 1);
@@ -704,10 +695,8 @@ namespace Mimenia.Common
         public static string Left(string param, int length)
         {
             //we start at 0 since we want to get the characters starting from the
-            //left and with the specified lenght and assign it to a variable
-            string result = param.Substring(0, length);
-            //return the result of the operation
-            return result;
+            //left and with the specified lenght
+            return param.Substring(0, length);
         }
 
         /// <summary>
@@ -719,10 +708,8 @@ namespace Mimenia.Common
         public static string Right(string param, int length)
         {
             //start at the index based on the lenght of the sting minus
-            //the specified lenght and assign it a variable
-            string result = param.Substring(param.Length - length, length);
-            //return the result of the operation
-            return result;
+            //the specified lenght
+            return param.Substring(param.Length - length, length);
         }
     }
 }
