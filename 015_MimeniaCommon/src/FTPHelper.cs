@@ -125,7 +125,7 @@ namespace Mimenia.Common
             // caller.
             try
             {
-                String fileZip = "";
+                String caminhoArquivo = "";
 
                 //verificando se os parametros foram informados
                 if (this._usuarioFTP.Trim() == "")
@@ -156,28 +156,28 @@ namespace Mimenia.Common
 
                 //verificando se optou por informar apenas o nome do arquivo 
                 if (this._pastaLocal != "")
-                    fileZip = this._pastaLocal + "\\" + this._arquivoUpload;
+                    caminhoArquivo = this._pastaLocal + "\\" + this._arquivoUpload;
                 else
-                    fileZip = this._arquivoUpload;
+                    caminhoArquivo = this._arquivoUpload;
 
                 //obtendo o arquivo desejado
-                if (!File.Exists(fileZip))
+                if (!File.Exists(caminhoArquivo))
                 { 
                     msgRet = "O arquivo " + this._arquivoUpload + " não foi encontrado.";
                     return false;
                 }
 
-                FileInfo fileInf = new FileInfo(fileZip);
+                FileInfo fileInf = new FileInfo(caminhoArquivo);
                 FtpWebRequest reqFTP;
-                string EnderecoFTP2 = "";
+                string enderecoArquivo = "";
 
                 //criando o objeto de requisição FTP, retirando 'ftp://' do endereço caso esteja duplicado
                 if (this._enderecoFTP.Substring(0, 3) != "ftp")
-                    EnderecoFTP2 = "ftp://" + this._enderecoFTP + "/" + fileInf.Name;
+                    enderecoArquivo = "ftp://" + this._enderecoFTP + "/" + fileInf.Name;
                 else
-                    EnderecoFTP2 = this._enderecoFTP + "/" + fileInf.Name;
+                    enderecoArquivo = this._enderecoFTP + "/" + fileInf.Name;
 
-                reqFTP = (FtpWebRequest)FtpWebRequest.Create(new Uri(EnderecoFTP2));
+                reqFTP = (FtpWebRequest)FtpWebRequest.Create(new Uri(enderecoArquivo));
 
                 // Seta as credenciais da conexão FTP
                 if (this._usuarioFTP != "" && this._usuarioFTP != null)
@@ -336,23 +336,22 @@ namespace Mimenia.Common
                 using FtpWebResponse respFTP = (FtpWebResponse)reqFTP.GetResponse();
 
                 //lê o object 
-                using Stream objectpStream = respFTP.GetResponseStream();
-                long tamanho = respFTP.ContentLength;
+                using Stream streamResposta = respFTP.GetResponseStream();
 
                 int tamanhobuffer = 2048;
                 int leitura;
                 byte[] buffer = new byte[tamanhobuffer];
-                leitura = objectpStream.Read(buffer, 0, tamanhobuffer);
+                leitura = streamResposta.Read(buffer, 0, tamanhobuffer);
 
-                // Copies until the server stream ends; the ContentLength read above is not used to
+                // Copies until the server stream ends; the response's ContentLength is not used to
                 // stop.
                 while (leitura > 0)
                 {
                     arquivoTemp.Write(buffer, 0, leitura);
-                    leitura = objectpStream.Read(buffer, 0, tamanhobuffer);
+                    leitura = streamResposta.Read(buffer, 0, tamanhobuffer);
                 }
 
-                objectpStream.Close();
+                streamResposta.Close();
                 arquivoTemp.Close();
                 respFTP.Close();
 
@@ -680,9 +679,9 @@ namespace Mimenia.Common
             {
                 FtpWebRequest reqFTP;
                 // Like the upload, the scheme is prepended only when the address lacks it.
-                String EnderecoFTP = (this._enderecoFTP.StartsWith("ftp") ? "" : "ftp://") + this._enderecoFTP + "/" + fileName;
+                String enderecoArquivo = (this._enderecoFTP.StartsWith("ftp") ? "" : "ftp://") + this._enderecoFTP + "/" + fileName;
 
-                reqFTP = (FtpWebRequest)WebRequest.Create(new System.Uri(EnderecoFTP));
+                reqFTP = (FtpWebRequest)WebRequest.Create(new System.Uri(enderecoArquivo));
                 reqFTP.UseBinary = true;
                 reqFTP.UsePassive = this._modoPassivo;
 
