@@ -112,7 +112,6 @@ namespace Mimenia.Common
         {
             DataTable dt = new DataTable();
             int totalPropriedades = 0;
-            int numLinha = 1;
             if (tipos != null)
             {
                 foreach (Type tipo in tipos)
@@ -145,8 +144,8 @@ namespace Mimenia.Common
                 object[] rows;
                 // Rows are read starting from the first type in the list, so tipos[0] must be the
                 // type of the items in the collection.
-                Type tipo2 = (Type)tipos[0];
-                PropertyInfo[] propriedades2 = tipo2.GetProperties();
+                Type tipoItem = (Type)tipos[0];
+                PropertyInfo[] propriedadesItem = tipoItem.GetProperties();
 
 
                 if (collection != null)
@@ -156,9 +155,8 @@ namespace Mimenia.Common
                         // Each row array is sized from the columns of every listed type, so nested
                         // objects found while filling must come from those same types.
                         rows = new object[totalPropriedades];
-                        PreencherLinhas(objetoBE, rows, propriedades2, tipos, dt, tipo2);
+                        PreencherLinhas(objetoBE, rows, propriedadesItem, tipos, dt, tipoItem);
                         dt.Rows.Add(rows);
-                        numLinha++;
                     }
                 }
                 else
