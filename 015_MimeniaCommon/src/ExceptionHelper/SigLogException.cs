@@ -86,13 +86,13 @@ namespace Mimenia.Common.ExceptionHelper
             }
 
             mensagem.Append(" - Erro: " + ex.Message);
-            StackTrace mStackTrace = new StackTrace(ex, true);
+            StackTrace stackTrace = new StackTrace(ex, true);
             // Frame 0 is the method where the exception was thrown. Line and column are 0 when no
             // symbol file is present, and those parts are then left out.
-            StackFrame mStackFrame = mStackTrace.GetFrame(0);
-            mensagem.Append(mStackFrame.GetMethod().Name.ToString() != "" ? " - MethodName: " + mStackFrame.GetMethod().Name.ToString() : "");
-            mensagem.Append(mStackFrame.GetFileLineNumber().ToString() != "" && mStackFrame.GetFileLineNumber().ToString() != "0" ? " - Line: " + mStackFrame.GetFileLineNumber().ToString() : "");
-            mensagem.Append(mStackFrame.GetFileColumnNumber().ToString() != "" && mStackFrame.GetFileColumnNumber().ToString() != "0" ? " - Column: " + mStackFrame.GetFileColumnNumber().ToString() : "");
+            StackFrame stackFrame = stackTrace.GetFrame(0);
+            mensagem.Append(stackFrame.GetMethod().Name != "" ? " - MethodName: " + stackFrame.GetMethod().Name : "");
+            mensagem.Append(stackFrame.GetFileLineNumber().ToString() != "" && stackFrame.GetFileLineNumber().ToString() != "0" ? " - Line: " + stackFrame.GetFileLineNumber().ToString() : "");
+            mensagem.Append(stackFrame.GetFileColumnNumber().ToString() != "" && stackFrame.GetFileColumnNumber().ToString() != "0" ? " - Column: " + stackFrame.GetFileColumnNumber().ToString() : "");
 
             if (ex.InnerException != null)
             {
