@@ -118,9 +118,7 @@ namespace Mimenia.Common
 
                 if (retorno != "")
                 {
-                    string s = retorno.Replace("__", "#");
-                    Array sValores = s.Split(char.Parse("#"));
-                    return sValores;
+                    return retorno.Replace("__", "#").Split(char.Parse("#"));
                 }
                 return null;
             }

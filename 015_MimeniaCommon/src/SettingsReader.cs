@@ -29,9 +29,7 @@ namespace Mimenia.Common
 				NameValueCollection nameValueCollection = (NameValueCollection)ConfigurationManager.GetSection(sectionName);
 
 				// Pega o valor da chave
-                string ret = nameValueCollection[keyName];
-
-                return ret;
+                return nameValueCollection[keyName];
             }
 			catch (NullReferenceException e)
 			{

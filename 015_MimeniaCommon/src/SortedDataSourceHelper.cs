@@ -31,8 +31,7 @@ namespace Mimenia.Common
                     direction = "DESC";
                 }
                 
-                string sortExp = sortExpression + " " + direction;
-                dv.Sort = sortExp;
+                dv.Sort = sortExpression + " " + direction;
             }
             return dv;
         }

@@ -236,7 +236,7 @@ namespace Mimenia.Common
                 xmlDoc.XmlResolver = null;
                 try
                 {
-                    xmlDoc.LoadXml(value.ToString());
+                    xmlDoc.LoadXml(value);
                 }
                 catch
                 {
