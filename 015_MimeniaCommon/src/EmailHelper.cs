@@ -132,9 +132,9 @@ namespace Mimenia.Common
 
                 if (_anexos != null)
                 {
-                    foreach (string _item in _anexos)
+                    foreach (string anexo in _anexos)
                     {
-                        Attachment att = new Attachment(_item);
+                        Attachment att = new Attachment(anexo);
                         mail.Attachments.Add(att);
                     }
                 }
@@ -167,7 +167,7 @@ namespace Mimenia.Common
         {
             // UserState carries the subject passed to SendAsync, so the log line can name the
             // message.
-            string token = (string)e.UserState;
+            string assunto = (string)e.UserState;
 
             if (e.Cancelled)
             {
@@ -179,13 +179,13 @@ namespace Mimenia.Common
             {
                 try
                 {
-                    LogMsgHelper _objLogMsgHelper = new LogMsgHelper();
-                    _objLogMsgHelper.TipoMsg = TipoMsg.Erro;
-                    _objLogMsgHelper.UsuarioId = 1;
+                    LogMsgHelper logMsgHelper = new LogMsgHelper();
+                    logMsgHelper.TipoMsg = TipoMsg.Erro;
+                    logMsgHelper.UsuarioId = 1;
                     // The log text is passed with 255, and ValorizarMensagem is called before the
                     // other fields here.
-                    _objLogMsgHelper.ValorizarMensagem("Falha no envio de e-mail (" + token + ") com a descrição: " + e.Error.ToString(), 255);
-                    _objLogMsgHelper.GravarLogMsg();
+                    logMsgHelper.ValorizarMensagem("Falha no envio de e-mail (" + assunto + ") com a descrição: " + e.Error.ToString(), 255);
+                    logMsgHelper.GravarLogMsg();
                 }
                 catch (Exception)
                 {
