@@ -1024,7 +1024,7 @@ namespace E066FTPNet
                             {
                                 // The listed name replaces the pattern in ArquivoDownload, which
                                 // ReceberArquivoSFTP then joins to the folder.
-                                _arquivoDownload = Convert.ToString((string)item.getFilename());
+                                _arquivoDownload = item.getFilename();
                                 // Names of four characters or fewer are skipped. This drops "."
                                 // and ".." and also a name such as "a.tx". Skipped entries still
                                 // use up a slot of QtdDownload.
@@ -1045,7 +1045,7 @@ namespace E066FTPNet
                             Tamir.SharpSsh.jsch.ChannelSftp.LsEntry item = (Tamir.SharpSsh.jsch.ChannelSftp.LsEntry)filenames[i];
                             if (item != null)
                             {
-                                _arquivoDownload = Convert.ToString((string)item.getFilename());
+                                _arquivoDownload = item.getFilename();
                                 if (_arquivoDownload.Length > 4)
                                 {
                                     if (!ReceberArquivoSFTP(ref msgRet))

@@ -554,7 +554,7 @@ namespace ECRFTPNET
 				// Each NLST line is taken as a file name. Depending on the server it may include
 				// the folder prefix, which the containment check then judges.
 				while ((fileName = sr.ReadLine()) != null) {
-					listaDeArquivos.Add(fileName.ToString());
+					listaDeArquivos.Add(fileName);
 				}
 
 				sr.Close();
@@ -887,7 +887,7 @@ namespace ECRFTPNET
 								ChannelSftp.LsEntry le = (ChannelSftp.LsEntry)ls[i];
 								if (le != null)
 								{
-									_arquivoDownload = Convert.ToString(le.getFilename());
+									_arquivoDownload = le.getFilename();
 									// Names of 4 characters or fewer are skipped without any
 									// error, which also drops "." and "..".
 									if (_arquivoDownload.Length > 4 && !ArquivoNaPastaLocal(_arquivoDownload))
@@ -913,7 +913,7 @@ namespace ECRFTPNET
 								ChannelSftp.LsEntry le = (ChannelSftp.LsEntry)ls[i];
 								if (le != null)
 								{
-									_arquivoDownload = Convert.ToString(le.getFilename());
+									_arquivoDownload = le.getFilename();
 									if (_arquivoDownload.Length > 4 && !ArquivoNaPastaLocal(_arquivoDownload))
 									{
 										msgRet = "O arquivo " + _arquivoDownload + " não pode ser salvo fora da pasta " + _pastaLocal + ".";
