@@ -846,8 +846,7 @@ namespace ECRFTPNET
 				session = jSch.getSession(_usuarioFTP, servidorDeFTP, _portaFTP);
 				MyUserInfo ui = new MyUserInfo();
 				ui.setPassword = _senhaFTP;
-				UserInfo UserInfo = ui;
-				session.setUserInfo(UserInfo);
+				session.setUserInfo(ui);
 
 				try
 				{
@@ -1145,8 +1144,7 @@ namespace ECRFTPNET
 				session = jSch.getSession(_usuarioFTP, servidorDeFTP, _portaFTP);
 				MyUserInfo ui = new MyUserInfo();
 				ui.setPassword = _senhaFTP;
-				UserInfo UserInfo = ui;
-				session.setUserInfo(UserInfo);
+				session.setUserInfo(ui);
 				try
 				{
 					session.connect();
@@ -1291,8 +1289,7 @@ namespace ECRFTPNET
 				session = jSch.getSession(_usuarioFTP, servidorDeFTP, _portaFTP);
 				MyUserInfo ui = new MyUserInfo();
 				ui.setPassword = _senhaFTP;
-				UserInfo UserInfo = ui;
-				session.setUserInfo(UserInfo);
+				session.setUserInfo(ui);
 
 				try
 				{
