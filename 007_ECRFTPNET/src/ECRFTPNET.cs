@@ -859,7 +859,7 @@ namespace ECRFTPNET
 				}
 				Channel channel = session.openChannel("sftp");
 				channel.connect();
-				ChannelSftp c = (ChannelSftp)channel;
+				ChannelSftp sftp = (ChannelSftp)channel;
 
 				//Se o arquivo existir, efetua o download, se não retorna false
 				ArrayList ls;
@@ -867,7 +867,7 @@ namespace ECRFTPNET
 				{
 					// The path passed to ls contains ArquivoDownload, so it can act as a wildcard.
 					// Any exception, including a missing folder, is reported as "not found."
-					ls = c.ls(pastaServidor + "/" + _arquivoDownload);
+					ls = sftp.ls(pastaServidor + "/" + _arquivoDownload);
 				}
 				catch (Exception)
 				{				
@@ -1029,15 +1029,15 @@ namespace ECRFTPNET
 				uri.Port = _portaFTP;
 				uri.Path = pastaServidor + "/" + fileName;
 				uri.Scheme = Uri.UriSchemeFtp;
-				FtpWebRequest fTPRequest = (FtpWebRequest)FtpWebRequest.Create(uri.Uri);
+				FtpWebRequest request = (FtpWebRequest)FtpWebRequest.Create(uri.Uri);
 
-				fTPRequest.UseBinary = true;
-				fTPRequest.UsePassive = _modoPassivo;
-				fTPRequest.Credentials = new NetworkCredential(_usuarioFTP, _senhaFTP);
+				request.UseBinary = true;
+				request.UsePassive = _modoPassivo;
+				request.Credentials = new NetworkCredential(_usuarioFTP, _senhaFTP);
 				//Chamar método para deletar o arquivo FTP.
-				fTPRequest.Method = WebRequestMethods.Ftp.DeleteFile;
+				request.Method = WebRequestMethods.Ftp.DeleteFile;
 
-				FtpWebResponse res = (FtpWebResponse)fTPRequest.GetResponse();
+				FtpWebResponse res = (FtpWebResponse)request.GetResponse();
 				res.Close();
 				msgRet = "";
 				return true;
@@ -1161,11 +1161,11 @@ namespace ECRFTPNET
 				//Enviar o arquivo para o SFTP													
 				Channel channel = session.openChannel("sftp");
 				channel.connect();
-				ChannelSftp c = (ChannelSftp)channel;
+				ChannelSftp sftp = (ChannelSftp)channel;
 				try
 				{
 					// OVERWRITE replaces an existing remote file with the same name.
-					c.put(enderecoSFTP_Aux, pastaServidor + "/" + objFile.Name, ChannelSftp.OVERWRITE);
+					sftp.put(enderecoSFTP_Aux, pastaServidor + "/" + objFile.Name, ChannelSftp.OVERWRITE);
 				}
 				catch (Tamir.SharpSsh.jsch.SftpException ex)
 				{
@@ -1176,8 +1176,8 @@ namespace ECRFTPNET
 				fs.Close();
 				objFile = null;
 				// quit and exit close the channel; the SSH session is disconnected below.
-				c.quit();
-				c.exit();
+				sftp.quit();
+				sftp.exit();
 				msgRet = "";
 				return true;
 			}
@@ -1303,13 +1303,13 @@ namespace ECRFTPNET
 
 				Channel channel = session.openChannel("sftp");
 				channel.connect();
-				ChannelSftp c = (ChannelSftp)channel;
+				ChannelSftp sftp = (ChannelSftp)channel;
 
 				//Se o arquivo existir, efetua o download, se não retorna false
 				ArrayList ls;
 				try
 				{
-					ls = c.ls(pastaServidor + "/" + _arquivoDownload);
+					ls = sftp.ls(pastaServidor + "/" + _arquivoDownload);
 				}
 				catch (Exception)
 				{
@@ -1334,7 +1334,7 @@ namespace ECRFTPNET
 					SftpProgressMonitor monitor = new MyProgressMonitor();
 					// The local target is overwritten. The monitor only receives transfer
 					// progress.
-					c.get(pastaServidor + "/" + _arquivoDownload, _pastaLocal + "\\" + _arquivoDownload, monitor, ChannelSftp.OVERWRITE); 
+					sftp.get(pastaServidor + "/" + _arquivoDownload, _pastaLocal + "\\" + _arquivoDownload, monitor, ChannelSftp.OVERWRITE); 
 				}
 				catch (Exception ex)
 				{
@@ -1348,7 +1348,7 @@ namespace ECRFTPNET
 				{
 					try
 					{
-						c.rm(pastaServidor + "/" + _arquivoDownload);
+						sftp.rm(pastaServidor + "/" + _arquivoDownload);
 					}
 					catch (Exception ex)
 					{
@@ -1357,8 +1357,8 @@ namespace ECRFTPNET
 					}
 				}
 				//fechar os arquivos abertos.
-				c.quit();
-				c.exit();
+				sftp.quit();
+				sftp.exit();
 				msgRet = "";
 				return true;
 			}
