@@ -103,7 +103,7 @@ namespace ECRFTPNET
 				// call on the same object will not fall back to 22.
 				if (_portaFTP == 0) { _portaFTP = 21; }
 
-				String enderecoFTP_Aux = "";
+				String nomeArquivoUpload = "";
 				if (!Consiste(ref msgRet)) { return false; }
 
 				if (_pastaLocal.Trim() == "")
@@ -123,9 +123,9 @@ namespace ECRFTPNET
 				}
 
 				//Montar o nome completo do arquivo que está na pasta a ser enviado para o FTP
-				enderecoFTP_Aux = _pastaLocal + "\\" + _arquivoUpload;
+				nomeArquivoUpload = _pastaLocal + "\\" + _arquivoUpload;
 				//verifica se o arquivo existe
-				if (!File.Exists(enderecoFTP_Aux))
+				if (!File.Exists(nomeArquivoUpload))
 				{
 					msgRet = "O arquivo " + _arquivoUpload + " não foi encontrado no diretório " + _pastaLocal + ".";
 					return false;
@@ -182,7 +182,7 @@ namespace ECRFTPNET
 					pastaServidor = "";
 				}
 
-				FileInfo objFile = new FileInfo(enderecoFTP_Aux);
+				FileInfo objFile = new FileInfo(nomeArquivoUpload);
 
 				if (pastaServidor.Length > 1)
 				{ 
@@ -1057,7 +1057,7 @@ namespace ECRFTPNET
 			{
 				if (_portaFTP == 0) { _portaFTP = 22; }
 
-				String enderecoSFTP_Aux = "";
+				String nomeArquivoUpload = "";
 				if (!Consiste(ref msgRet)) { return false; }
 
 				if (_pastaLocal.Trim() == "")
@@ -1077,9 +1077,9 @@ namespace ECRFTPNET
 				}
 
 				//Montar o nome completo do arquivo que está na pasta a ser enviado para o FTP
-				enderecoSFTP_Aux = _pastaLocal + "\\" + _arquivoUpload;
+				nomeArquivoUpload = _pastaLocal + "\\" + _arquivoUpload;
 				//verifica se o arquivo existe
-				if (!File.Exists(enderecoSFTP_Aux))
+				if (!File.Exists(nomeArquivoUpload))
 				{
 					msgRet = "O arquivo " + _arquivoUpload + " não foi encontrado no diretório " + _pastaLocal + ".";
 					return false;
@@ -1137,7 +1137,7 @@ namespace ECRFTPNET
 				}
 
 				//Extraido as configuraçãoes ok.  
-				FileInfo objFile = new FileInfo(enderecoSFTP_Aux);
+				FileInfo objFile = new FileInfo(nomeArquivoUpload);
 				    									
 				//Conectar no SFTP											
 				JSch jSch = new JSch();
@@ -1165,7 +1165,7 @@ namespace ECRFTPNET
 				try
 				{
 					// OVERWRITE replaces an existing remote file with the same name.
-					sftp.put(enderecoSFTP_Aux, pastaServidor + "/" + objFile.Name, ChannelSftp.OVERWRITE);
+					sftp.put(nomeArquivoUpload, pastaServidor + "/" + objFile.Name, ChannelSftp.OVERWRITE);
 				}
 				catch (Tamir.SharpSsh.jsch.SftpException ex)
 				{
