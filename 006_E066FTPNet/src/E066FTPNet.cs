@@ -682,12 +682,12 @@ namespace E066FTPNet
                 reqFTP.UsePassive = _modoPassivo;
                 reqFTP.Credentials = new NetworkCredential(_usuarioFTP, _senhaFTP);
                 StreamReader responseFilesList = new StreamReader(reqFTP.GetResponse().GetResponseStream());
-                string reader = responseFilesList.ReadLine();
-                while (reader != null)
+                string fileName = responseFilesList.ReadLine();
+                while (fileName != null)
                 {
                     // Each line of the NLST response is stored as it is, with no filtering.
-                    listaArquivos.Add(reader);
-                    reader = responseFilesList.ReadLine();
+                    listaArquivos.Add(fileName);
+                    fileName = responseFilesList.ReadLine();
                 }
 
                 responseFilesList.Close();
@@ -1509,9 +1509,9 @@ namespace E066FTPNet
 
                 try
                 {
-                    Tamir.SharpSsh.jsch.SftpProgressMonitor st = new MyProgressMonitor();
+                    Tamir.SharpSsh.jsch.SftpProgressMonitor monitor = new MyProgressMonitor();
                     // OVERWRITE replaces an existing local file of the same name.
-                    sftp.get((_pasta + "/" + _arquivoDownload), arquivoLocal, st, Tamir.SharpSsh.jsch.ChannelSftp.OVERWRITE);
+                    sftp.get((_pasta + "/" + _arquivoDownload), arquivoLocal, monitor, Tamir.SharpSsh.jsch.ChannelSftp.OVERWRITE);
                 }
                 catch (Exception ex)
                 {
