@@ -977,8 +977,8 @@ namespace E066FTPNet
                 // Absolute, as ReceberArquivoSFTP fetches each listed name.
                 if (_pasta.Length > 1 && !_pasta.Substring(0, 1).Equals("/"))
                     _pasta = "/" + _pasta;
-                Tamir.SharpSsh.jsch.JSch shell = new Tamir.SharpSsh.jsch.JSch();
-                session = shell.getSession(_usuarioFTP, _host, _portaFTP);
+                Tamir.SharpSsh.jsch.JSch jSch = new Tamir.SharpSsh.jsch.JSch();
+                session = jSch.getSession(_usuarioFTP, _host, _portaFTP);
                 Tamir.SharpSsh.jsch.UserInfo ui = new MyUserInfo
                 {
                     setPassword = _senhaFTP
@@ -1292,10 +1292,10 @@ namespace E066FTPNet
                 FileInfo infoArquivo = new FileInfo(nomeArquivoUpload);
 
 
-                Tamir.SharpSsh.jsch.JSch shell = new Tamir.SharpSsh.jsch.JSch();
+                Tamir.SharpSsh.jsch.JSch jSch = new Tamir.SharpSsh.jsch.JSch();
 
 
-                session = shell.getSession(_usuarioFTP, _host, _portaFTP);
+                session = jSch.getSession(_usuarioFTP, _host, _portaFTP);
                 // The password goes through MyUserInfo. Its behaviour during connect is defined in
                 // MyUserInfo.
                 Tamir.SharpSsh.jsch.UserInfo ui = new MyUserInfo
@@ -1454,10 +1454,10 @@ namespace E066FTPNet
                     _pasta = "/" + _pasta;
 
 
-                Tamir.SharpSsh.jsch.JSch shell = new Tamir.SharpSsh.jsch.JSch();
+                Tamir.SharpSsh.jsch.JSch jSch = new Tamir.SharpSsh.jsch.JSch();
 
 
-                session = shell.getSession(_usuarioFTP, _host, _portaFTP);
+                session = jSch.getSession(_usuarioFTP, _host, _portaFTP);
                 Tamir.SharpSsh.jsch.UserInfo ui = new MyUserInfo
                 {
                     setPassword = _senhaFTP
