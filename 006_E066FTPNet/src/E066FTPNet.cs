@@ -541,8 +541,6 @@ namespace E066FTPNet
                     return false;
                 }
 
-                // Read but not used. The loop below stops at end of stream, not at this length.
-                long cl = response.ContentLength;
                 int bufferSize = 2048;
                 int readCount;
                 byte[] buffer = new byte[bufferSize];

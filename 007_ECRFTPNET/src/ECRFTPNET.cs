@@ -398,8 +398,6 @@ namespace ECRFTPNET
 					response.Close();
 					return false;
 				}
-				//Total do arquivo
-				long cl = response.ContentLength;
 				int bufferSize = 2048;
 
 				//armazenar os dados
