@@ -411,6 +411,7 @@ namespace E066FTPNet
         public bool ReceberArquivo(ref string msgRet)
         {
             FileStream outputStream = null;
+            FtpWebResponse response = null;
             try
             {
                 // Set before validation, so the port parsing below sees 21 as the default.
@@ -526,7 +527,7 @@ namespace E066FTPNet
                 reqFTP.UseBinary = true;
                 reqFTP.UsePassive = _modoPassivo;
                 reqFTP.Credentials = new NetworkCredential(_usuarioFTP, _senhaFTP);
-                FtpWebResponse response = (FtpWebResponse)reqFTP.GetResponse();
+                response = (FtpWebResponse)reqFTP.GetResponse();
 
                 Stream ftpStream;
 
@@ -537,7 +538,6 @@ namespace E066FTPNet
                 catch (Exception ex1)
                 {
                     msgRet = "Não foi possível a conexão ao endereço de FTP. Verifique as configurações.";
-                    response.Close();
                     return false;
                 }
 
@@ -548,7 +548,6 @@ namespace E066FTPNet
                 if (!ftpStream.CanRead)
                 {
                     msgRet = "Não foi possível a leitura no endereço de FTP. Verifique as configurações.";
-                    response.Close();
                     return false;
                 }
 
@@ -588,6 +587,8 @@ namespace E066FTPNet
             {
                 if (outputStream != null)
                     outputStream.Close();
+                if (response != null)
+                    response.Close();
             }
         }
 

@@ -270,6 +270,7 @@ namespace ECRFTPNET
 		public bool ReceberArquivo(ref string msgRet)
 		{
 			FileStream outputStream = null;
+			FtpWebResponse response = null;
 			try
 			{
 				if (_portaFTP == 0) { _portaFTP = 21; }
@@ -382,7 +383,7 @@ namespace ECRFTPNET
 
 				// GetResponse sends RETR and is where a missing or unreadable remote file throws,
 				// caught by the outer handler.
-				FtpWebResponse response = (FtpWebResponse)request.GetResponse();
+				response = (FtpWebResponse)request.GetResponse();
 
 				//Criando objeto para a leitura da resposta do servidor FTP
 				Stream ftpStream;
@@ -395,7 +396,6 @@ namespace ECRFTPNET
 					// These messages use += so they keep any text left in msgRet by the earlier
 					// checks.
 					msgRet += "Não foi possível a conexão ao endereço de FTP. Verifique as configurações.";
-					response.Close();
 					return false;
 				}
 				int bufferSize = 2048;
@@ -408,7 +408,6 @@ namespace ECRFTPNET
 				if (!ftpStream.CanRead)
 				{
 					msgRet += "Não foi possível a leitura no endereço de FTP. Verifique as configurações.";
-					response.Close();
 					return false;
 				}
 
@@ -447,6 +446,7 @@ namespace ECRFTPNET
 			finally
 			{
 				if (outputStream != null) { outputStream.Close(); }
+				if (response != null) { response.Close(); }
 			}
 		}
 		
